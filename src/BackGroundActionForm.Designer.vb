@@ -1,0 +1,46 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class BackGroundActionForm
+    Inherits CustomForm
+
+    'フォームがコンポーネントの一覧をクリーンアップするために dispose をオーバーライドします。
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Windows フォーム デザイナーで必要です。
+    Private components As System.ComponentModel.IContainer
+
+    'メモ: 以下のプロシージャは Windows フォーム デザイナーで必要です。
+    'Windows フォーム デザイナーを使用して変更できます。  
+    'コード エディターを使って変更しないでください。
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me._infomationLabel = New System.Windows.Forms.Label()
+        Me.SuspendLayout()
+        '
+        '_infomationLabel
+        '
+        Me._infomationLabel.Location = New System.Drawing.Point(13, 9)
+        Me._infomationLabel.Name = "_infomationLabel"
+        Me._infomationLabel.Size = New System.Drawing.Size(100, 20)
+        '
+        'BackGroundActionForm
+        '
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Inherit
+        Me.AutoValidate = System.Windows.Forms.AutoValidate.Disable
+        Me.ClientSize = New System.Drawing.Size(180, 39)
+        Me.ControlBox = False
+        Me.Controls.Add(Me._infomationLabel)
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "BackGroundActionForm"
+        Me.TopMost = True
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents _infomationLabel As System.Windows.Forms.Label
+End Class

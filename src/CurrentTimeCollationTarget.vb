@@ -1,0 +1,82 @@
+''' <summary>
+''' A single shared instance. The private constructor forces callers to go through GetInstance.
+''' </summary>
+Public Class CurrentTimeCollationTarget
+    Implements ICollationTarget
+
+    Private Shared _instance As CurrentTimeCollationTarget
+
+    Public Event DataInput As EventHandler(Of DataInputEventArgs)
+
+    ''' <summary>
+    ''' Never a tab stop; assignments are ignored.
+    ''' </summary>
+    Public Property TabStop As Boolean
+        Get
+            Return False
+        End Get
+        Set(value As Boolean)
+        End Set
+    End Property
+
+    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs)
+
+    Public Event ComparisonValueCountUpdated As EventHandler
+
+
+    Public Shared Function GetInstance() As CurrentTimeCollationTarget
+        ' Created on first use and reused for every later call.
+        If IsNothing(_instance) Then
+            _instance = New CurrentTimeCollationTarget()
+        End If
+        Return _instance
+    End Function
+
+    Private Sub New()
+
+    End Sub
+
+    ''' <summary>
+    ''' The index is ignored. The system time is read again on every call, so two reads can differ.
+    ''' </summary>
+    Public Function GetCollationValue(ByVal index As Integer) As Object Implements ICollationTarget.GetCollationValue
+        Return SystemParameterUtility.GetCurrentSystemTime()
+    End Function
+
+    ''' <summary>
+    ''' Always returns exactly one element, whatever the index.
+    ''' </summary>
+    Public Function GetAllCollationValues(ByVal index As Integer) As List(Of Object) Implements ICollationTarget.GetAllCollationValues
+        Dim list = New List(Of Object)
+        list.Add(GetCollationValue(0))
+        Return list
+    End Function
+
+    ''' <summary>
+    ''' The value comes from the clock, so add, remove and clear do nothing.
+    ''' </summary>
+    Public Sub AddCollationValue() Implements ICollationTarget.AddCollationValue
+
+    End Sub
+
+    Public Sub RemoveCollationValue(ByVal rowIndex As Integer) Implements ICollationTarget.RemoveCollationValue
+
+    End Sub
+
+    Public Sub ClearCollationValue() Implements ICollationTarget.ClearCollationValue
+
+    End Sub
+
+
+    ''' <summary>
+    ''' Implements the interface event under another name. The shown code never raises it.
+    ''' </summary>
+    Private Event CollationCountUpdated As EventHandler Implements ICollationTarget.CollationCountInitialized
+
+    Public Function GetCollationInputControl(ByVal index As Integer) As Control Implements ICollationTarget.GetCollationInputControl
+
+        Return Nothing
+
+    End Function
+
+End Class
