@@ -60,7 +60,7 @@ Public Class BtDropDownBox
 
 #Region "IBtInputControlインターフェース"
 
-    Public Shadows Property TabStop() As Boolean
+    Public Shadows Property TabStop() As Boolean Implements ICollationTarget.TabStop
         Get
             Return MyBase.TabStop
         End Get
@@ -329,9 +329,9 @@ Public Class BtDropDownBox
 
 #Region "イベント"
 
-    Public Event DataInput As EventHandler(Of DataInputEventArgs)
-    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements IFocusTransitionTarget.FocusTransitionRequested
-    Public Event ComparisonValueCountUpdated As EventHandler
+    Public Event DataInput As EventHandler(Of DataInputEventArgs) Implements ICollationTarget.DataInput
+    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements IFocusTransitionTarget.FocusTransitionRequested, ICollationTarget.FocusTransitionRequested
+    Public Event ComparisonValueCountUpdated As EventHandler Implements ICollationTarget.ComparisonValueCountUpdated
 
 #End Region
 

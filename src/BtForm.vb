@@ -155,7 +155,7 @@ Public Class BtForm
             End If
             ' A control that is both an input and a collation control is reset and also has its
             ' collation value cleared.
-            Dim collationControl As BtCollationControl = TryCast(childControl, BtCollationControl)
+            Dim collationControl As ICollationTarget = TryCast(childControl, ICollationTarget)
             If (collationControl IsNot Nothing) Then
                 collationControl.ClearCollationValue()
             End If
@@ -166,7 +166,7 @@ Public Class BtForm
             If (inputComponent IsNot Nothing) Then
                 inputComponent.Reset()
             End If
-            Dim collationControl As BtCollationControl = TryCast(childComponent, BtCollationControl)
+            Dim collationControl As ICollationTarget = TryCast(childComponent, ICollationTarget)
             If (collationControl IsNot Nothing) Then
                 collationControl.ClearCollationValue()
             End If

@@ -903,6 +903,14 @@ Partial Public Class BtHistoryDataView
     End Sub
 
 
+    ''' <summary>テーブルビューのキー・スクロール・フォーカス遷移イベントを登録する</summary>
+    Private Sub SetEventHandler()
+        AddHandler _logDisplayTableView.KeyDown, AddressOf LogDisplayTableView_KeyDown
+        AddHandler _logDisplayTableView.KeyUp, AddressOf LogDisplayGirdBoxInTabTransition_KeyUp
+        AddHandler _logDisplayTableView.VScroll, AddressOf LogDisplayTableView_OnScroll
+        AddHandler _logDisplayTableView.FocusTransition, AddressOf LogDisplayTableView_OnFocusTransition
+    End Sub
+
     Private Sub LogDisplayTableView_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
 
         '選択中のモードによって処理を振り分け

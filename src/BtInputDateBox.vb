@@ -103,7 +103,7 @@ Public Class BtInputDateBox
 
 #Region "property"
     ''' <summary>タブ遷移の対象とするか</summary>
-    Public Shadows Property TabStop As Boolean
+    Public Shadows Property TabStop As Boolean Implements ICollationTarget.TabStop
         Get
             Return MyBase.TabStop
         End Get
@@ -418,7 +418,7 @@ Public Class BtInputDateBox
     ''' 入力確定されたときに発生するイベント
     ''' </summary>
     ''' <remarks></remarks>
-    Public Event DataInput As EventHandler(Of DataInputEventArgs)
+    Public Event DataInput As EventHandler(Of DataInputEventArgs) Implements ICollationTarget.DataInput
     ''' <summary>
     ''' フォーカス移動が要求された際に発生するイベント
     ''' </summary>
@@ -427,14 +427,14 @@ Public Class BtInputDateBox
     ''' <remarks>
     ''' Executedをイベントハンドラ内でTrueに設定することで基本遷移処理をキャンセル出来る
     ''' </remarks>
-    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements IFocusTransitionTarget.FocusTransitionRequested
+    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements IFocusTransitionTarget.FocusTransitionRequested, ICollationTarget.FocusTransitionRequested
     ''' <summary>
     ''' 照合値の件数が更新された際に発生する
     ''' </summary>
     ''' <remarks>
     ''' 追加・削除・クリア時に発生する。
     ''' </remarks>
-    Public Event ComparisonValueCountUpdated As EventHandler
+    Public Event ComparisonValueCountUpdated As EventHandler Implements ICollationTarget.ComparisonValueCountUpdated
     ''' <summary>
     ''' 照合値総数が初期化された際に発生する
     ''' </summary>

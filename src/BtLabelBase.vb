@@ -86,16 +86,16 @@ Public Class BtLabelBase
     '=========================================================================================
     ''' <summary>入力されたデータがSqliteに格納できる状態であることを通知するイベント</summary>
     Public Event DataInput As EventHandler(Of DataInputEventArgs) _
-        Implements IFilterControl.DataInput
+        Implements IFilterControl.DataInput, ICollationTarget.DataInput
 
     ''' <summary>入力失敗イベント</summary>
-    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs)
+    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements ICollationTarget.FocusTransitionRequested
 
     ''' <summary>初期化イベント。ログ削除ボタン押下時。</summary>
     Public Event AfterReset As EventHandler Implements IFilterControl.AfterReset
 
     ''' <summary>比較値変化イベント</summary>
-    Public Event ComparisonValueCountUpdated As EventHandler
+    Public Event ComparisonValueCountUpdated As EventHandler Implements ICollationTarget.ComparisonValueCountUpdated
 
     ''' <summary>照合値初期化イベント</summary>
     Private Event CollationCountUpdated As EventHandler Implements ICollationTarget.CollationCountInitialized
@@ -107,7 +107,7 @@ Public Class BtLabelBase
     ' プロパティ定義
     '=========================================================================================
     ''' <summary>参照・更新 Tabストップ</summary>
-    Public Shadows Property TabStop() As Boolean
+    Public Shadows Property TabStop() As Boolean Implements ICollationTarget.TabStop
         Get
             Return MyBase.TabStop
         End Get

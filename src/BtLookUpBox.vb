@@ -296,14 +296,14 @@ Public Class BtLookUpBox
     ''' コントロール値が入力されたときに発生します
     ''' </summary>
     ''' <remarks></remarks>
-    Public Event DataInput As EventHandler(Of DataInputEventArgs)
+    Public Event DataInput As EventHandler(Of DataInputEventArgs) Implements ICollationTarget.DataInput
     ''' <summary>
     ''' フォーカスの移動が要求された時に発生します。
     ''' </summary>
     ''' <remarks></remarks>
-    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs)
+    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements ICollationTarget.FocusTransitionRequested
 
-    Public Event ComparisonValueCountUpdated As EventHandler
+    Public Event ComparisonValueCountUpdated As EventHandler Implements ICollationTarget.ComparisonValueCountUpdated
 
     Private Event CollationCountUpdated As EventHandler Implements ICollationTarget.CollationCountInitialized
 
@@ -708,7 +708,7 @@ Public Class BtLookUpBox
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property TabStop() As Boolean
+    Public Property TabStop() As Boolean Implements ICollationTarget.TabStop
         Get
             ' Without an input textbox, TabStop reads False and setting it is ignored.
             If IsNothing(_inputTextBoxToolSettings) Then

@@ -221,7 +221,7 @@ Public Class BtLr1OutputDataControl
     Private Function GetOutputString(outputDataList As List(Of OutputDataInfo), separator As String) As String
         Dim result As String = [String].Empty
         Dim totalByteCount As Integer = 0
-        For i As [Integer] = 0 To outputDataList.Count - 1
+        For i As Integer = 0 To outputDataList.Count - 1
             Dim outputDataInfo As OutputDataInfo = outputDataList(i)
             Dim outputData As String = outputDataInfo.OutputData
             ' Only the fixed-format bytes of each item count toward the cap; separators are not

@@ -229,9 +229,9 @@ Public Class BtMasterCheckUtility
     End If
 
     For keyCount As Integer = 0 To 3
-      If 0 <= userMasterDataInfo.ItemFieldIndex(keyCount) Then
+      If 0 <= userMasterDataInfo.ItemKeysFieldIndex(keyCount) Then
         ''マスタディフェクト内のフィールドインデックスを戻すのではなく、返り値フィールドのインデックスを有効とする
-        selectFieldIndexes.Add(userMasterDataInfo.ItemFieldIndex(keyCount))
+        selectFieldIndexes.Add(userMasterDataInfo.ItemKeysFieldIndex(keyCount))
         ' Stores the position in the returned table, not the master field index. With voucher
         ' field 7, keys {2, 5, -1, -1} and order field 9, the request is {7, 2, 5, 9},
         ' voucherIndex 0, itemIndex {1, 2, -1, -1} and orderCountIndex 3. Rows are read by these

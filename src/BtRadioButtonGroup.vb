@@ -85,7 +85,7 @@ Public Class BtRadioButtonGroup
         End Get
     End Property
 
-    Public ReadOnly Property LogEditType(index As Integer) As App.Enums.InputControl Implements ILogItemControl.Item
+    Public ReadOnly Property LogEditType(index As Integer) As App.Enums.InputControl Implements ILogItemControl.LogEditType
         Get
             Return App.Enums.InputControl.RadioButton
         End Get

@@ -65,7 +65,7 @@ Public Class BtTableView
 #End Region
 #Region "IBtInputControl用プロパティ"
 
-    Public Shadows Property TabStop As Boolean
+    Public Shadows Property TabStop As Boolean Implements ICollationTarget.TabStop
         Get
             Return MyBase.TabStop
         End Get
@@ -280,7 +280,7 @@ Public Class BtTableView
     ''' <summary>
     ''' Every column is logged as plain text with no decimal places and no duplicate-reading check.
     ''' </summary>
-    Public ReadOnly Property LogEditType(index As Integer) As App.Enums.InputControl Implements ILogItemControl.Item
+    Public ReadOnly Property LogEditType(index As Integer) As App.Enums.InputControl Implements ILogItemControl.LogEditType
         Get
             Return App.Enums.InputControl.StringTextBox
         End Get
@@ -463,16 +463,16 @@ Public Class BtTableView
     End Property
 #End Region
 #Region "IBtInputControl用イベント"
-    Public Event DataInput As EventHandler(Of DataInputEventArgs)
+    Public Event DataInput As EventHandler(Of DataInputEventArgs) Implements ICollationTarget.DataInput
 #End Region
 
 #Region "IFocusTransitionTarget実装"
-    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements IFocusTransitionTarget.FocusTransitionRequested
+    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements IFocusTransitionTarget.FocusTransitionRequested, ICollationTarget.FocusTransitionRequested
 
 #End Region
 
 #Region "ISearchViewDisplayControl実装"
-    Public Event ComparisonValueCountUpdated As EventHandler
+    Public Event ComparisonValueCountUpdated As EventHandler Implements ICollationTarget.ComparisonValueCountUpdated
 #End Region
 
 #Region "ICollationTarget実装"

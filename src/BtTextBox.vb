@@ -687,7 +687,7 @@ Public Class BtTextBox
     ''' <summary>
     ''' This box holds a single element, so index is ignored by these ILogItemControl members.
     ''' </summary>
-    Public ReadOnly Property LogEditType(index As Integer) As Enums.InputControl Implements ILogItemControl.Item
+    Public ReadOnly Property LogEditType(index As Integer) As Enums.InputControl Implements ILogItemControl.LogEditType
         Get
             Return GetLogTableInputControl()
         End Get
@@ -860,7 +860,7 @@ Public Class BtTextBox
     ''' データ入力処理の前処理のイベント
     ''' </summary>
     ''' <remarks>データ入力処理の前に発生します。</remarks>
-    Public Event DataInput As EventHandler(Of DataInputEventArgs) Implements IFilterControl.DataInput
+    Public Event DataInput As EventHandler(Of DataInputEventArgs) Implements IFilterControl.DataInput, ICollationTarget.DataInput
 
     ''' <summary>
     ''' データ入力処理を行うかどうか決定するイベント
@@ -874,7 +874,7 @@ Public Class BtTextBox
     ''' フォーカス移動時に発生するイベント
     ''' </summary>
     ''' <remarks>FocusCancelEventArgs.Canceled にキャンセルするかを設定します。Trueの場合キャンセルです。デフォルトではTrueに設定されています。</remarks>
-    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements IFocusTransitionTarget.FocusTransitionRequested
+    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements IFocusTransitionTarget.FocusTransitionRequested, ICollationTarget.FocusTransitionRequested
 
 #End Region
 
@@ -894,7 +894,7 @@ Public Class BtTextBox
     ''' 比較値の数が更新されたときに発生するイベント
     ''' </summary>
     ''' <remarks>比較値を追加、削除、クリアした場合に発生します。</remarks>
-    Public Event ComparisonValueCountUpdated As EventHandler
+    Public Event ComparisonValueCountUpdated As EventHandler Implements ICollationTarget.ComparisonValueCountUpdated
 
 #End Region
 
@@ -2099,7 +2099,7 @@ Public Class BtTextBox
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shadows Property TabStop As Boolean
+    Public Shadows Property TabStop As Boolean Implements ICollationTarget.TabStop
         Get
             Return MyBase.TabStop
         End Get

@@ -6,12 +6,12 @@ Public Class CurrentDateCollationTarget
 
     Private Shared _instance As CurrentDateCollationTarget
 
-    Public Event DataInput As EventHandler(Of DataInputEventArgs)
+    Public Event DataInput As EventHandler(Of DataInputEventArgs) Implements ICollationTarget.DataInput
 
     ''' <summary>
     ''' Never a tab stop; assignments are ignored.
     ''' </summary>
-    Public Property TabStop As Boolean
+    Public Property TabStop As Boolean Implements ICollationTarget.TabStop
         Get
             Return False
         End Get
@@ -19,9 +19,9 @@ Public Class CurrentDateCollationTarget
         End Set
     End Property
 
-    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs)
+    Public Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs) Implements ICollationTarget.FocusTransitionRequested
 
-    Public Event ComparisonValueCountUpdated As EventHandler
+    Public Event ComparisonValueCountUpdated As EventHandler Implements ICollationTarget.ComparisonValueCountUpdated
 
 
     Public Shared Function GetInstance() As CurrentDateCollationTarget

@@ -1270,7 +1270,7 @@ Public Class DbAccess
     ''' exist, matching case. Otherwise the lookup throws, an error is stored, and an empty or
     ''' partial table comes back.
     ''' </summary>
-    Public Shared Function SelectValues(ByVal dbName As String, ByVal tableName As String, ByVal selectFields As List(Of String), ByVal conditionFieldValuePairs As List(Of FieldValuePair), ByVal isOrCondition As Boolean, ByVal matchType As FilteringMatchType, ByVal isDescending As Boolean, ByVal sortFields As List(Of String), ByVal limit As Integer, ByVal offset As Integer) As DataTable
+    Public Shared Function SelectValues(ByVal dbName As String, ByVal tableName As String, ByVal selectFields As List(Of String), ByVal conditionFieldValuePairs As List(Of FieldValuePair), Optional ByVal isOrCondition As Boolean = False, Optional ByVal matchType As FilteringMatchType = FilteringMatchType.ExactMatch, Optional ByVal isDescending As Boolean = False, Optional ByVal sortFields As List(Of String) = Nothing, Optional ByVal limit As Integer = 0, Optional ByVal offset As Integer = 0) As DataTable
 
         Dim result As New DataTable
 

@@ -34,6 +34,8 @@ Public Enum MusicalScale
 End Enum
 
 Public Enum OcrDateOutputPattern
+    ''' <summary>Format = 0 reads the date in the DatePattern of the same value.</summary>
+    Format = 0
     YYYYMMDD = 1
     YYYYMM = 2
     YYMMDD = 3

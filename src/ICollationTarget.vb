@@ -42,4 +42,23 @@ Public Interface ICollationTarget
 	''' </summary>
 	''' <param name="index">照合対象のインデックス</param>
 	Function GetCollationInputControl(ByVal index As Integer) As Control
+	''' <summary>
+	''' タブ遷移の対象かどうか
+	''' </summary>
+	Property TabStop As Boolean
+
+	''' <summary>
+	''' フォーカス遷移が要求された際に発生します
+	''' </summary>
+	Event FocusTransitionRequested As EventHandler(Of FocusCancelEventArgs)
+
+	''' <summary>
+	''' データが入力された際に発生します
+	''' </summary>
+	Event DataInput As EventHandler(Of DataInputEventArgs)
+
+	''' <summary>
+	''' 照合値の件数が変化した際に発生します
+	''' </summary>
+	Event ComparisonValueCountUpdated As EventHandler
 End Interface

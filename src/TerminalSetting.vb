@@ -12,7 +12,7 @@ Public Class TerminalSetting
     Public Const DEFAULT_ROUTE_TYPE As App.Enums.TransmissionRouteType = App.Enums.TransmissionRouteType.UsbCom
 
     ''' <summary>OSの言語名</summary>
-    Public Shared ReadOnly OS_LANGUAGE_NAME As String
+    Public Shared ReadOnly OS_LANGUAGE_NAME As String = Globalization.CultureInfo.CurrentUICulture.Name
 
     ''' <summary>アプリの言語名</summary>
     Public Const APP_LANGUAGE_NAME As String = "ja"
@@ -63,70 +63,70 @@ Public Class TerminalSetting
     Public Const PATH_LOG_DRIVE_NO_FOLDER As String = PATH_DRIVE_NO_1
 
     ''' アプリの画面サイズ
-    Public Shared ReadOnly WINDOW_SIZE As Drawing.Size
+    Public Shared ReadOnly WINDOW_SIZE As Drawing.Size = New Drawing.Size(240, 320)
 
     ''' パッシブモード状態
     Public Const IS_PASSIVE_MODE As Boolean = True
 
     ''' フォーカス時の枠線色
-    Public Shared ReadOnly FRAME_COLOR As Drawing.Color
+    Public Shared ReadOnly FRAME_COLOR As Drawing.Color = Drawing.Color.Blue
 
     ''' フォーカス時の枠線幅
     Public Const FOCUS_BORDER_WIDTH As Integer = 2
 
     ''' グリッドの明るいグレーのタイトル前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_LIGHT_GRAY As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_LIGHT_GRAY As Drawing.Color = Drawing.Color.Black
     ''' グリッドの明るいグレーのタイトル背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_LIGHT_GRAY As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_LIGHT_GRAY As Drawing.Color = Drawing.Color.LightGray
     ''' グリッドの明るいグレーのデータ前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_LIGHT_GRAY As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_LIGHT_GRAY As Drawing.Color = Drawing.Color.Black
     ''' グリッドの明るいグレーのデータ背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_LIGHT_GRAY As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_LIGHT_GRAY As Drawing.Color = Drawing.Color.WhiteSmoke
 
     ''' グリッドの青のタイトル前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_BLUE As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_BLUE As Drawing.Color = Drawing.Color.White
     ''' グリッドの青のタイトル背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_BLUE As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_BLUE As Drawing.Color = Drawing.Color.Blue
     ''' グリッドの青のデータ前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_BLUE As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_BLUE As Drawing.Color = Drawing.Color.Black
     ''' グリッドの青のデータ背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_BLUE As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_BLUE As Drawing.Color = Drawing.Color.LightCyan
 
     ''' グリッドの赤のタイトル前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_RED As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_RED As Drawing.Color = Drawing.Color.White
     ''' グリッドの赤のタイトル背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_RED As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_RED As Drawing.Color = Drawing.Color.Red
     ''' グリッドの赤のデータ前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_RED As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_RED As Drawing.Color = Drawing.Color.Black
     ''' グリッドの赤のデータ背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_RED As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_RED As Drawing.Color = Drawing.Color.MistyRose
 
     ''' グリッドの緑のタイトル前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_GREEN As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_GREEN As Drawing.Color = Drawing.Color.White
     ''' グリッドの緑のタイトル背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_GREEN As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_GREEN As Drawing.Color = Drawing.Color.Green
     ''' グリッドの緑のデータ前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_GREEN As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_GREEN As Drawing.Color = Drawing.Color.Black
     ''' グリッドの緑のデータ背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_GREEN As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_GREEN As Drawing.Color = Drawing.Color.Honeydew
 
     ''' グリッドの橙のタイトル前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_ORANGE As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_ORANGE As Drawing.Color = Drawing.Color.White
     ''' グリッドの橙のタイトル背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_ORANGE As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_ORANGE As Drawing.Color = Drawing.Color.DarkOrange
     ''' グリッドの橙のデータ前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_ORANGE As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_ORANGE As Drawing.Color = Drawing.Color.Black
     ''' グリッドの橙のデータ背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_ORANGE As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_ORANGE As Drawing.Color = Drawing.Color.PapayaWhip
 
     ''' グリッドの暗いグレーのタイトル前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_DARK_GRAY As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_TITLE_DARK_GRAY As Drawing.Color = Drawing.Color.White
     ''' グリッドの暗いグレーのタイトル背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_DARK_GRAY As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_TITLE_DARK_GRAY As Drawing.Color = Drawing.Color.DimGray
     ''' グリッドの暗いグレーのデータ前景色
-    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_DARK_GRAY As Drawing.Color
+    Public Shared ReadOnly FORE_COLOR_GRID_BOX_DATA_DARK_GRAY As Drawing.Color = Drawing.Color.Black
     ''' グリッドの暗いグレーのデータ背景色
-    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_DARK_GRAY As Drawing.Color
+    Public Shared ReadOnly BACK_COLOR_GRID_BOX_DATA_DARK_GRAY As Drawing.Color = Drawing.Color.Gainsboro
 
     ''' OCR設定ファイル
     Public Const DEFAULT_OCR_SETTING_INI_FILE As String = "\FlashDisk\Windows\OCRSetting.ini"

@@ -1,0 +1,2 @@
+Namespace Bt
+End Namespace
