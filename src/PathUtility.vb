@@ -4,7 +4,7 @@ Public Class PathUtility
     Public Shared Function GetApplicationDirectory() As String
         ' The assembly's CodeBase is reduced to its folder, which comes back without a trailing
         ' separator.
-        Return Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+        Return Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath)
     End Function
 
     ''' <summary> 指定のPath名が存在するかチェックする </summary>
