@@ -294,7 +294,9 @@ Public Class BtDataFormatControl
 
             Dim targetTableItemName As String = _logItems(i).TableItemName
             Dim targetTableItemValue As String = _logItems(i).GetFormattedLogDataDb(_recordType, logItemControl.GetLogData(_logItems(i).LogDataIndex))
-            If Not ErrorManager.GetError = Nothing Then
+            Dim errorMessage As String = ErrorManager.GetError
+            If Not errorMessage = Nothing Then
+                ErrorManager.SetError(errorMessage)
                 Return Nothing
             End If
 
@@ -1093,7 +1095,9 @@ Public Class BtDataFormatControl
 
             Dim targetTableItemName As String = _logItems(i).TableItemName
             Dim targetTableItemValue As String = _logItems(i).GetFormattedLogDataDb(_recordType, logItemControl.GetLogData(index))
-            If Not ErrorManager.GetError = Nothing Then
+            Dim errorMessage As String = ErrorManager.GetError
+            If Not errorMessage = Nothing Then
+                ErrorManager.SetError(errorMessage)
                 Return False
             End If
 

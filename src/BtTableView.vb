@@ -1173,7 +1173,8 @@ Public Class BtTableView
     ''' </summary>
     ''' <returns>ログテーブル定義</returns>
     Public Function GetLogTableFieldType(index As Integer) As App.Enums.SqLiteFieldType Implements ILogItemControl.GetLogTableFieldType
-        Dim table As DataTable = CType(Me.DataSource, DataTable)
+        ' index is a column of the source rows (as GetCellData reads them), not of the display table.
+        Dim table As DataTable = _originalDataSource
 
         'データテーブル未作成時、テキスト型を返す。
         If IsNothing(table) Then
@@ -1187,7 +1188,7 @@ Public Class BtTableView
 
         'テーブル要素を取得
         Dim targetColumn As System.Data.DataColumn = table.Columns(index)
-        Dim columnType As Type = targetColumn.GetType()
+        Dim columnType As Type = targetColumn.DataType
 
         If columnType Is GetType(Int64) Then
             Return App.Enums.SqLiteFieldType.IntegerNumber
@@ -1205,6 +1206,8 @@ Public Class BtTableView
 
     Private Function GetCellLogData(columnIndex As Integer, rowIndex As Integer) As String
         Dim cellData As Object = GetCellData(columnIndex, rowIndex)
+        ' An empty cell (DBNull, or "" when there is no such row) has no number to convert.
+        If TypeOf cellData Is DBNull OrElse TypeOf cellData Is String Then Return cellData.ToString()
 
         If Me.GetLogTableFieldType(columnIndex) = App.Enums.SqLiteFieldType.IntegerNumber Then
             Return CType(cellData, Int64).ToString(System.Globalization.CultureInfo.InvariantCulture)

@@ -166,7 +166,7 @@ Public Class LogFileOutput
 
                 ' 書き込みが終了している場合(書き込みエラーが発生していない場合)は、結果(出力ファイルパス)を設定
                 If (writeError = False) Then
-                    outputFiles.Add(logFormat.PathDriveLogDataBase)
+                    outputFiles.Add(outputFilePath)
                 End If
             Next
         Catch ex As Exception
