@@ -1,2 +1,0 @@
-Namespace Bt
-End Namespace
