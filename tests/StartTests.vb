@@ -20,7 +20,6 @@ Public Class StartTests
             Assert.Equal("ver.", Find(Of BtLabel)(form, "BtLabel_Version").Text)
             Dim version = GetType(BtTopMenuWindowForm).Assembly.GetName().Version.ToString()
             Assert.Equal(version, Find(Of Control)(form, "BtSystemParameter_Version").Text)
-            form.Close()
         End Using
     End Sub
 
