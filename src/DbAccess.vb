@@ -30,7 +30,7 @@ Public Class DbAccess
     ''' matches them literally.
     ''' </summary>
     Private Shared ReadOnly ESCAPE_WILDCARD_CHARS As New List(Of String)(
-        New String() {"*",
+        New String() {"_",
                       "%"})
 
     ''' <summary>接続中のデータベースリスト</summary>
@@ -676,7 +676,7 @@ Public Class DbAccess
                     For i As Integer = 0 To valueCount - 1
 
                         Dim fieldValue As String
-                        fieldValue = CmdGetValue(cmdIndex, i)
+                        fieldValue = CmdGetValue(dbIndex, cmdIndex, i)
 
                         ' : 空文字の場合、数値型の空文字を考慮し、DBNull.Valueを設定する
                         If fieldValue = String.Empty AndAlso data.Columns(i).DataType IsNot GetType(String) Then
@@ -1069,6 +1069,14 @@ Public Class DbAccess
         If conditionFieldValuePairs IsNot Nothing Then
             For Each conditionPair As FieldValuePair In conditionFieldValuePairs
 
+                Dim targetFieldType As String
+                targetFieldType = GetLowerCaseFieldType(fieldInfoDic(conditionPair.Field))
+
+                ' An empty LIKE value on a non-text field adds no term and no placeholder.
+                If matchType <> FilteringMatchType.ExactMatch AndAlso String.IsNullOrEmpty(conditionPair.Value) AndAlso targetFieldType <> SQLITE_DATA_TYPE_TEXT Then
+                    Continue For
+                End If
+
                 If String.IsNullOrEmpty(condition) Then
                     condition = condition & "WHERE "
                 Else
@@ -1079,12 +1087,9 @@ Public Class DbAccess
                     End If
                 End If
 
-                Dim targetFieldType As String
-                targetFieldType = GetLowerCaseFieldType(fieldInfoDic(conditionPair.Field))
-
                 If matchType <> FilteringMatchType.ExactMatch Then
                     If Not String.IsNullOrEmpty(conditionPair.Value) OrElse targetFieldType = SQLITE_DATA_TYPE_TEXT Then
-                        condition = condition & EncloseDoubleQuotations(conditionPair.Field) & " LIKE ?"
+                        condition = condition & EncloseDoubleQuotations(conditionPair.Field) & " LIKE ? ESCAPE '" & ESCAPE_CHAR & "'"
                     End If
                 Else
                     ' Exact match. An empty value on a non-text field is searched as IS NULL with
@@ -1103,21 +1108,18 @@ Public Class DbAccess
             Next
         End If
 
-        If matchType <> FilteringMatchType.ExactMatch AndAlso Not String.IsNullOrEmpty(condition) Then
-            condition += " ESCAPE '" & ESCAPE_CHAR & "'"
-        End If
-
         Return condition
 
     End Function
 
     ''' <summary>
     ''' The test on value and field type must stay identical to the one in GetSelectSqlCondition,
-    ''' because that test decided which pairs received a ? placeholder. Each value is bound with its
-    ''' pair's position i as the parameter index.
+    ''' because that test decided which pairs received a ? placeholder. Each value is bound to the
+    ''' next placeholder slot, so pairs without a placeholder take no slot.
     ''' </summary>
     Private Shared Sub ReplacePlaceholder(ByVal conditionFieldValuePairs As List(Of FieldValuePair), ByVal stateIndex As Integer, ByVal fieldTypeDic As Dictionary(Of String, String), ByVal matchType As FilteringMatchType)
 
+        Dim slot As Integer = 0
         For i As Integer = 0 To conditionFieldValuePairs.Count - 1
 
             Dim targetFieldType As String
@@ -1132,7 +1134,8 @@ Public Class DbAccess
                     conditionFieldValue = conditionFieldValuePairs(i).Value
                 End If
 
-                Bt.FileLib.SQLite.btSQLiteCmdSetParam(stateIndex, i, New StringBuilder(conditionFieldValue))
+                Bt.FileLib.SQLite.btSQLiteCmdSetParam(stateIndex, slot, New StringBuilder(conditionFieldValue))
+                slot += 1
             End If
         Next
 
@@ -1225,7 +1228,7 @@ Public Class DbAccess
 
                 ' COUNT(*) always yields exactly one row, so a single read is enough. The value
                 ' arrives as text and is parsed with the invariant culture.
-                result = Integer.Parse(CmdGetValue(cmdIndex, 0), CultureInfo.InvariantCulture)
+                result = Integer.Parse(CmdGetValue(dbIndex, cmdIndex, 0), CultureInfo.InvariantCulture)
 
             Finally
                 Bt.FileLib.SQLite.btSQLiteCmdResetParam(cmdIndex)
@@ -1436,7 +1439,7 @@ Public Class DbAccess
                     For i As Integer = 0 To valueCount - 1
 
                         Dim fieldValue As String
-                        fieldValue = CmdGetValue(cmdIndex, i)
+                        fieldValue = CmdGetValue(dbIndex, cmdIndex, i)
 
                         ' : 空文字の場合、数値型の空文字を考慮し、DBNull.Valueを設定する
                         If fieldValue = String.Empty AndAlso result.Columns(i).DataType IsNot GetType(String) Then
@@ -1501,8 +1504,8 @@ Public Class DbAccess
 
                 Do While Bt.FileLib.SQLite.btSQLiteCmdRead(cmdIndex) <> 0
 
-                    Dim fieldName As String = CmdGetValue(cmdIndex, 1)
-                    Dim fieldType As String = CmdGetValue(cmdIndex, 2)
+                    Dim fieldName As String = CmdGetValue(dbIndex, cmdIndex, 1)
+                    Dim fieldType As String = CmdGetValue(dbIndex, cmdIndex, 2)
 
                     If String.IsNullOrEmpty(fieldType) Then
                         fieldType = SQLITE_DATA_TYPE_TEXT
@@ -1571,8 +1574,8 @@ Public Class DbAccess
 
                 Do While Bt.FileLib.SQLite.btSQLiteCmdRead(cmdIndex) <> 0
 
-                    Dim fieldName As String = CmdGetValue(cmdIndex, 1)
-                    Dim fieldType As String = CmdGetValue(cmdIndex, 2)
+                    Dim fieldName As String = CmdGetValue(dbIndex, cmdIndex, 1)
+                    Dim fieldType As String = CmdGetValue(dbIndex, cmdIndex, 2)
 
                     If String.IsNullOrEmpty(fieldType) Then
                         fieldType = SQLITE_DATA_TYPE_TEXT
@@ -1732,7 +1735,7 @@ Public Class DbAccess
     ''' two-byte characters plus a two-byte terminator. The text is turned into a managed string
     ''' before this returns, and the next call reuses the buffer, so calls must not overlap.
     ''' </summary>
-    Private Shared Function CmdGetValue(ByVal stateIndex As Integer, ByVal col As Integer) As String
+    Private Shared Function CmdGetValue(ByVal dbIndex As Integer, ByVal stateIndex As Integer, ByVal col As Integer) As String
 
         Dim buf As String
         Dim ret As Integer
@@ -1742,7 +1745,7 @@ Public Class DbAccess
 
         If ret < 0 Then
             If ret = -432 Then
-                Dim sqliteError As Integer = Bt.FileLib.SQLite.btSQLiteGetErrorCode(1)
+                Dim sqliteError As Integer = Bt.FileLib.SQLite.btSQLiteGetErrorCode(dbIndex)
 
                 Throw New DbAccessException(sqliteError)
             End If
