@@ -823,8 +823,19 @@ Public Class BtDropDownBox
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The key handling below runs first; the desktop combo box's own arrow handling (which would
+    ''' change the selection in tab-transition mode) only gets the keys it leaves unhandled.
+    ''' </summary>
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        BtDropDownList_KeyDown(Me, e)
+        If Not e.Handled Then
+            MyBase.OnKeyDown(e)
+        End If
+    End Sub
+
     ''' <summary>キーを押した瞬間の処理を行います</summary>
-    Private Sub BtDropDownList_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub BtDropDownList_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         ' 何らかの理由でTabStopがTrueになることがあるため、TabStopの変更処理はEnter入力の処理に移動
         Select Case e.KeyCode
             Case Keys.Enter

@@ -70,6 +70,34 @@ Public Class BtRadioButton
         End Set
     End Property
 
+    ''' <summary>
+    ''' Arrow keys reach KeyDown, where the group moves between its buttons, as on the device; the
+    ''' desktop container would otherwise move focus into the inner button.
+    ''' </summary>
+    Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+        Select Case keyData
+            Case Keys.Up, Keys.Down, Keys.Left, Keys.Right
+                Return True
+        End Select
+        Return MyBase.IsInputKey(keyData)
+    End Function
+
+    ''' <summary>
+    ''' A click gives the inner button focus on the desktop; its focus and keys are passed on as the
+    ''' wrapper's, as on the device where the wrapper keeps focus.
+    ''' </summary>
+    Private Sub BaseRadioButton_PreviewKeyDown(ByVal sender As Object, ByVal e As PreviewKeyDownEventArgs) Handles BaseRadioButton.PreviewKeyDown
+        e.IsInputKey = IsInputKey(e.KeyData)
+    End Sub
+
+    Private Sub BaseRadioButton_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles BaseRadioButton.KeyDown
+        OnKeyDown(e)
+    End Sub
+
+    Private Sub BaseRadioButton_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles BaseRadioButton.GotFocus
+        OnGotFocus(e)
+    End Sub
+
     Public Sub New()
 
         ' この呼び出しは、Windows フォーム デザイナで必要です。

@@ -131,7 +131,7 @@ Public Class ImageContainer
         End If
 
         ' キャッシュに存在しない場合
-        Dim imageFileInfo As New FileInfo(imageFilePathLower)
+        Dim imageFileInfo As New FileInfo(imageFilePath)
         ' Files larger than 1258291 bytes (1.2 × 1048576) are neither loaded nor cached.
         If (MAX_IMAGEFILE_SIZE < imageFileInfo.Length) Then
             ' 画像のサイズが大きすぎる場合 null を返却
@@ -139,7 +139,9 @@ Public Class ImageContainer
         End If
 
         ' キャッシュに追加 && 参照カウンタを設定
-        Dim createdImage As Image = New Bitmap(imageFilePathLower)
+        ' Read as named (only the cache key is lowercased) through System.IO, which takes the device
+        ' path; the bitmap keeps the stream.
+        Dim createdImage As Image = New Bitmap(New MemoryStream(File.ReadAllBytes(imageFilePath)))
         _cache.Add(imageFilePathLower, createdImage)
         ' A new entry starts at one reference, held by the first caller.
         _referenceCounter(createdImage) = 1

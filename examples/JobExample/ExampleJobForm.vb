@@ -10,6 +10,8 @@ Public Class ExampleJobForm
         Me.ClientSize = New Size(240, 320)
         Me.KeyPreview = True
         ' The job's screens, one line each.
+        Me.AddScreen(New SelectionScreen())
+        Me.AddScreen(New DisplayScreen())
     End Sub
 
     Private Sub AddScreen(ByVal screen As BtScreen)
