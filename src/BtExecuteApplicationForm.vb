@@ -68,7 +68,7 @@ Public Class BtExecuteApplicationForm
     ''' KScriptシュミレータ実行時のコマンドライン
     ''' </summary>
     ''' <remarks></remarks>
-    Private Const KSCRIPT_ARGUMENT_FORMAT As String = "{0} -r {1}"
+    Private Const KSCRIPT_ARGUMENT_FORMAT As String = """{0}"" -r {1}"
 
     ''' <summary>
     ''' プロセス終了キーの押下回数
@@ -174,6 +174,10 @@ Public Class BtExecuteApplicationForm
             ' This is modal, so the caller is blocked until the form closes. The Closed handler
             ' then clears the shared instance so the next press can open one.
             _currentExecuteApplicationForm.ShowDialog()
+            ' A wake-up reset while this window was open exited the program inside this modal loop.
+            ' Under Mono that ends only this loop and leaves the menu's loop waiting for ever, so the
+            ' program ends here as it does on the device.
+            If Not EntryPoint.IsContinue Then Environment.Exit(0)
             Return
         End If
 
@@ -363,8 +367,9 @@ ERROR_HANDLER:
     Private Function CreateArguments() As String
         If IsKScript() Then
             Dim tmpFilePath As String = PathUtility.Combine(PathUtility.StorageTypeToWindowsPath(_applicationStorageDestination), _applicationFileName)
-            ' Example: "a.sb3" becomes the storage path joined with "a.sb3", then " -r ", then
-            ' this assembly's CodeBase. ApplicationArguments are not used.
+            ' Example: "a.sb3" becomes the storage path joined with "a.sb3" in double quotes, so
+            ' its backslashes reach the interpreter as they are, then " -r ", then this assembly's
+            ' CodeBase. ApplicationArguments are not used.
             Return String.Format(KSCRIPT_ARGUMENT_FORMAT, tmpFilePath, Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
         End If
         Return _applicationArguments

@@ -2,8 +2,10 @@ Partial Public Class DateAndTimeSettingDialog
     Inherits BtForm
 
 
-    Private Shared ReadOnly MIN_SYSTEM_DATE_TIME As DateTime   ' システム時刻に設定可能な最小値
-    Private Shared ReadOnly MAX_SYSTEM_DATE_TIME As DateTime   ' システム時刻に設定可能な最大値
+    ' The years DateUtility reads from two digits (up to 2079), so every date the terminal keeps
+    ' reads back the same.
+    Private Shared ReadOnly MIN_SYSTEM_DATE_TIME As DateTime = New DateTime(1980, 1, 1)   ' システム時刻に設定可能な最小値
+    Private Shared ReadOnly MAX_SYSTEM_DATE_TIME As DateTime = New DateTime(2079, 12, 31, 23, 59, 59)   ' システム時刻に設定可能な最大値
 
     Public Sub New()
         InitializeComponent()
@@ -32,7 +34,7 @@ Partial Public Class DateAndTimeSettingDialog
 
     Private Sub EditDateAndTimeDialog_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ' 現在のシステム日付を取得・初期表示
-        Dim today As DateTime = Date.Now
+        Dim today As DateTime = Now
 
         ' 日付を設定
         Me._inputDateBox.Text = DateUtility.FormatDate(today, Me._inputDateBox.OutputPattern, Me._inputDateBox.OutputSeparator)

@@ -66,6 +66,9 @@ Public Class EntryPoint
                         Try
                             ' UnhandledExceptionをフック
                             AddHandler System.AppDomain.CurrentDomain.UnhandledException, AddressOf AppDomain_UnhandledException
+                            ' The desktop message loop catches an event handler's exception itself; handing it
+                            ' on lets it leave Application.Run to the Catch below, as on the device.
+                            AddHandler Application.ThreadException, Sub(sender, e) System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e.Exception).Throw()
                             ' フラグを立てて
                             _isContinue = True
                             ' メッセージループに入る
@@ -88,7 +91,7 @@ Public Class EntryPoint
         ' This is still True only when the message loop ended without ExitTerminal clearing it,
         ' such as after a caught exception, so the application starts again.
         If _isContinue Then
-            System.Diagnostics.Process.Start(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase, String.Empty)
+            System.Diagnostics.Process.Start(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath, String.Empty)
         End If
     End Sub
 

@@ -90,7 +90,7 @@ Public Class SystemParameterUtility
     ''' <returns>Date</returns>
     ''' <remarks></remarks>
     Public Shared Function GetCurrentSystemDate() As DateTime
-        Return DateTime.Now
+        Return Now
     End Function
 
     ''' <summary>
@@ -99,7 +99,7 @@ Public Class SystemParameterUtility
     ''' <returns>Timespan</returns>
     ''' <remarks></remarks>
     Public Shared Function GetCurrentSystemTime() As TimeSpan
-        Return DateTime.Now.TimeOfDay
+        Return Now.TimeOfDay
     End Function
 
 #End Region
@@ -241,8 +241,8 @@ Public Class SystemParameterUtility
     End Function
 
     Private Shared Function GetSystemDate() As String
-        ' Date and time are both taken from GetCurrentSystemDate, which is DateTime.Now, and not
-        ' from GetCurrentSystemTime.
+        ' Date and time are both taken from GetCurrentSystemDate, which is the terminal's Now, and
+        ' not from GetCurrentSystemTime.
         Return DateUtility.FormatDate(GetCurrentSystemDate(), _
                                       App.Enums.DatePattern.YYYYMMDD, _
                                       App.Enums.DateSeparator.Slash)
