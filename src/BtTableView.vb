@@ -770,6 +770,8 @@ Public Class BtTableView
         'データグリッドエラー対策用プロパティ設定
         If IsNothing(DataSource) Then
             DataSource = New DataTable
+            ' The device's grid only shows rows; the desktop grid would offer an empty row to add.
+            DirectCast(DataSource, DataTable).DefaultView.AllowNew = False
         End If
 
         '何らかのデータが入っていれば表示
@@ -872,6 +874,8 @@ Public Class BtTableView
 
             UpdateTableStyles(displayData)
 
+            ' Loaded unbound: the desktop grid would follow each row of the load with its stale row list.
+            DataSource = Nothing
             currentTable.BeginLoadData()
 
             Using dr As IDataReader = displayData.CreateDataReader()
@@ -879,6 +883,7 @@ Public Class BtTableView
             End Using
 
             currentTable.EndLoadData()
+            DataSource = currentTable
 
         Finally
             If Not IsNothing(displayData) Then
@@ -1462,10 +1467,8 @@ Public Class BtTableView
 
     Private Sub VScrollPage(direction As Boolean)
         Dim firstScrollBar As VScrollBar
-        ' Reads the scroll bar through reflection, so the private field name "m_sbVert" must exist
-        ' on the runtime type.
-        firstScrollBar = DirectCast(Me.[GetType]().GetField("m_sbVert", _
-            BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.GetField).GetValue(Me), VScrollBar)
+        ' The desktop grid hands out its scroll bar; the device's private field "m_sbVert" is not there.
+        firstScrollBar = DirectCast(Me.VertScrollBar, VScrollBar)
 
         If Not firstScrollBar.Visible Then : Exit Sub : End If
 
@@ -1493,8 +1496,7 @@ Public Class BtTableView
 
     Private Sub HScrollPosition(direction As Boolean)
         Dim firstScrollBar As HScrollBar
-        firstScrollBar = DirectCast(Me.[GetType]().GetField("m_sbHorz", _
-            BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.GetField).GetValue(Me), HScrollBar)
+        firstScrollBar = DirectCast(Me.HorizScrollBar, HScrollBar)
 
         If Not firstScrollBar.Visible Then : Exit Sub : End If
 
@@ -1708,6 +1710,13 @@ Public Class BtTableView
             _parent = parent
             _backColorPattern = backColorPattern
             _grayoutRowList = grayoutRowList
+        End Sub
+
+        ''' <summary>
+        ''' The device's grid has no cell editor. The desktop column would put a text box in the
+        ''' current cell and move the focus into it.
+        ''' </summary>
+        Protected Overrides Sub Edit(source As CurrencyManager, rowNum As Integer, bounds As Rectangle, [readOnly] As Boolean, displayText As String, cellIsVisible As Boolean)
         End Sub
 
         Protected Overrides Sub Paint(g As Drawing.Graphics, bounds As Drawing.Rectangle, _

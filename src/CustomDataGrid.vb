@@ -86,6 +86,22 @@ Public Class CustomDataGrid
     End Sub
 
     'Protected Methods
+    ''' <summary>
+    ''' The device's grid hands every key to OnKeyDown, where the mode decides. The desktop grid
+    ''' would take navigation keys first as dialog keys; in edit mode it keeps those but Enter,
+    ''' Left and Right, so that it moves its current row as the device's grid does.
+    ''' </summary>
+    Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+        If _keyOperationType = KeyOperationType.TabTransition Then
+            Return True
+        End If
+        Select Case keyData
+            Case Keys.Enter, Keys.Left, Keys.Right
+                Return True
+        End Select
+        Return MyBase.IsInputKey(keyData)
+    End Function
+
     Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
         ' Any mode other than TabTransition falls through to edit handling.
         If _keyOperationType = KeyOperationType.TabTransition Then
