@@ -720,7 +720,7 @@ Public Class BtMasterCheckControl
 
             If Not String.IsNullOrEmpty(voucher) Then
                 sb.Append(" AND MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
-                sb.Append(" = " & DbAccess.EncloseDoubleQuotations(voucher))
+                sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
             End If
         End If
 
@@ -1682,7 +1682,7 @@ Public Class BtMasterCheckControl
         ' 作業No.が空ではない場合のみWhere文を作成
         If Not String.IsNullOrEmpty(voucher) Then
             sb.Append(" WHERE MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(voucher))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
 
         ' Grouping by the master keys collapses the one-to-many join with the log table into one
@@ -1757,7 +1757,7 @@ Public Class BtMasterCheckControl
             ' The subquery and the outer WHERE pin the same voucher and keys, so the subquery
             ' yields a single value for the row being updated.
             sb.Append("MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(voucher))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
             sb.Append(" AND MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
             sb.Append(" = LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
         End If
@@ -1771,7 +1771,7 @@ Public Class BtMasterCheckControl
 
             sb.Append("MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName( _
                         BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER(i)).Field))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(itemKeys(i)))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", itemKeys(i)))
             sb.Append(" AND MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName( _
                         BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER(i)).Field))
             sb.Append(" = LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.ItemKeysFieldName(i)))
@@ -1812,7 +1812,7 @@ Public Class BtMasterCheckControl
         ' 作業No.を入力している場合、作業No.の条件が存在する
         If existsVoucher Then
             sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(voucher))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
 
         Dim k As Integer
@@ -1824,7 +1824,7 @@ Public Class BtMasterCheckControl
 
             sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName( _
                         BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER(k)).Field))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(itemKeys(k)))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", itemKeys(k)))
         Next
 
         Return sb.ToString()
@@ -1862,7 +1862,7 @@ Public Class BtMasterCheckControl
         ' 作業No.を入力している場合、作業No.の条件が存在する
         If existsVoucher Then
             sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(voucher))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
 
         Dim i As Integer
@@ -1874,7 +1874,7 @@ Public Class BtMasterCheckControl
 
             sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName( _
                         BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER(i)).Field))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(itemKeys(i)))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", itemKeys(i)))
         Next
 
         Return sb.ToString()
@@ -2232,7 +2232,7 @@ Public Class BtMasterCheckControl
         ' 作業No.が空ではない場合、Where文を作成する
         If Not String.IsNullOrEmpty(voucher) Then
             sb.Append(" WHERE " & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(voucher))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
 
         Return sb.ToString()
@@ -2259,7 +2259,7 @@ Public Class BtMasterCheckControl
         ' 作業No.が空ではない場合、Where文を作成する
         If Not String.IsNullOrEmpty(voucher) Then
             sb.Append(" WHERE " & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(voucher))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
         Return sb.ToString()
     End Function
@@ -2282,7 +2282,7 @@ Public Class BtMasterCheckControl
         ' 作業No.が空ではない場合、Where文を作成する
         If Not String.IsNullOrEmpty(voucher) Then
             sb.Append(" WHERE " & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
-            sb.Append(" = " & DbAccess.EncloseDoubleQuotations(voucher))
+            sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
 
         Return sb.ToString()

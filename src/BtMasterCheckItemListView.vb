@@ -526,13 +526,15 @@ Public Class BtMasterCheckItemListView
         '' 商品リストのフィールドタイプペア設定
         Dim fieldTypePairs As New List(Of FieldTypePair)
         fieldTypePairs.Add(New FieldTypePair("VoucherNo", "text"))
-        ' One field per configured key, named Item0, Item1 and so on. With two keys: Item0, Item1.
+        ' The query selects all four master key columns, so the configured keys (Item0, Item1 ...)
+        ' and the additional info columns after them make four fields together. With two keys:
+        ' Item0, Item1, AdditionalInfo2, AdditionalInfo3.
         For i As Integer = 0 To _itemKeysCount - 1
             fieldTypePairs.Add(New FieldTypePair("Item" & i.ToString(System.Globalization.CultureInfo.InvariantCulture), "text"))
         Next
-        fieldTypePairs.Add(New FieldTypePair("AdditionalInfo1", "text"))
-        fieldTypePairs.Add(New FieldTypePair("AdditionalInfo2", "text"))
-        fieldTypePairs.Add(New FieldTypePair("AdditionalInfo3", "text"))
+        For i As Integer = _itemKeysCount To BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER.Length - 1
+            fieldTypePairs.Add(New FieldTypePair("AdditionalInfo" & i.ToString(System.Globalization.CultureInfo.InvariantCulture), "text"))
+        Next
         fieldTypePairs.Add(New FieldTypePair("OrderNum", "integer"))
         fieldTypePairs.Add(New FieldTypePair("Remaining", "integer"))
         '' 商品リストの取得

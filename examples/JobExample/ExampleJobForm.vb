@@ -12,6 +12,11 @@ Public Class ExampleJobForm
         ' The job's screens, one line each.
         Me.AddScreen(New SelectionScreen())
         Me.AddScreen(New DisplayScreen())
+        Me.AddScreen(New CheckScreen())
+        Me.AddScreen(New MasterCheckScreen())
+        Me.AddScreen(New ItemListScreen())
+        Me.AddScreen(New ReceiveListScreen())
+        Me.AddScreen(New SearchScreen())
     End Sub
 
     Private Sub AddScreen(ByVal screen As BtScreen)
