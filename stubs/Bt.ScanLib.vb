@@ -116,6 +116,12 @@ Namespace Bt.ScanLib
             For Each id As Integer In BuzzerIds()
                 PutStruct(id, New LibDef.BT_BUZZER_PARAM With {.dwOn = 100, .dwOff = 0, .dwCount = 1, .bTone = 1, .bVolume = 2})
             Next
+            ' OCR (ids as OcrSettings passes them): enable, pattern, year digits, day, one-digit
+            ' month/day, output pattern, output separator, format bits low and high.
+            Dim ocrDefaults As Integer() = {1, 1, 3, 3, 1, 1, 0, -1, -1}
+            For i As Integer = 0 To ocrDefaults.Length - 1
+                PutInt(&H3100 + i, ocrDefaults(i))
+            Next
         End Sub
 
         Public Shared Function btScanSetProperty(ByVal id As Integer, ByVal value As IntPtr) As Integer

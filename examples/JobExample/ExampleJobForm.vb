@@ -10,6 +10,7 @@ Public Class ExampleJobForm
         Me.ClientSize = New Size(240, 320)
         Me.KeyPreview = True
         ' The job's screens, one line each.
+        Me.AddScreen(New InputScreen())
         Me.AddScreen(New SelectionScreen())
         Me.AddScreen(New DisplayScreen())
         Me.AddScreen(New CheckScreen())
