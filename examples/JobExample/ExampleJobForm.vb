@@ -18,6 +18,8 @@ Public Class ExampleJobForm
         Me.AddScreen(New ItemListScreen())
         Me.AddScreen(New ReceiveListScreen())
         Me.AddScreen(New SearchScreen())
+        Me.AddScreen(New JobDataScreen())
+        Me.AddScreen(New JobHistoryScreen())
     End Sub
 
     Private Sub AddScreen(ByVal screen As BtScreen)
