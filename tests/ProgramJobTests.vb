@@ -293,6 +293,7 @@ Public Class ProgramJobTests
                 time.Text = "181"
                 autoOff.Text = "1"
                 Press(form, Keys.F4)
+                Assert.Equal(3, catcher.Messages.Count)
                 Assert.False(form.IsDisposed)
                 Assert.Equal(timeBefore, SystemParameterUtility.GetBackLightTime())
                 Assert.Equal(autoOffBefore, SystemParameterUtility.GetAutoPowerOffTime())
