@@ -571,7 +571,7 @@ Public Class BtDataFormatControl
     Private Function CreateBackupFile(prefix As String) As Boolean
 
         Try
-            Dim nowDate As DateTime = DateTime.Now
+            Dim nowDate As DateTime = Now
             Dim nowDateInFileName As String = nowDate.ToString(FORMAT_BACKUPFILENAMEDATE, CultureInfo.InvariantCulture)
 
             ' Backup name example: a database named "Job1" is backed up as "_back__data_Job1_"

@@ -731,7 +731,7 @@ Public Class BtInputDateBox
         ' On failure an error is set and today is returned. Callers must check ErrorManager, since
         ' the returned value looks like a valid date.
         ErrorManager.SetError("日付への変換に失敗しました。")
-        Return DateTime.Today
+        Return Today
     End Function
 
     ''' <summary>共有パラメーターへの登録を行う</summary>
@@ -882,7 +882,7 @@ Public Class BtInputDateBox
                 ' On invalid input, today is shown in edit form and selected for retyping, and the
                 ' box stays in edit mode.
                 If Not CheckAndFixDisplayText() Then
-                    MyBase.Text = DateUtility.FormatDate(DateTime.Today, _outputPattern, Enums.DateSeparator.None)
+                    MyBase.Text = DateUtility.FormatDate(Today, _outputPattern, Enums.DateSeparator.None)
                     Me.SelectAll()
                     Return
                 End If
@@ -951,7 +951,7 @@ Public Class BtInputDateBox
                 ' Enter commits the shown text directly when it is valid. Invalid text is replaced
                 ' by today, and edit mode opens with it in separator-free form.
                 If Not CheckAndFixDisplayText() Then
-                    MyBase.Text = DateUtility.FormatDate(DateTime.Today, _outputPattern, _outputSeparator)
+                    MyBase.Text = DateUtility.FormatDate(Today, _outputPattern, _outputSeparator)
                     ChangeMode(Enums.KeyOperationType.EditMode, True)
                     Return
                 End If
@@ -1048,7 +1048,7 @@ Public Class BtInputDateBox
         err = ErrorManager.GetError()
         If err <> Nothing Then
             ' On failure, today is shown and no comparison value is added.
-            MyBase.Text = DateUtility.FormatDate(DateTime.Today, _outputPattern, _outputSeparator)
+            MyBase.Text = DateUtility.FormatDate(Today, _outputPattern, _outputSeparator)
             MessageUtility.ShowMessage(err)
             Return
         End If
@@ -1105,7 +1105,7 @@ Public Class BtInputDateBox
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function GetToday() As DateTime
-        Dim dateToday = DateUtility.RoundDate(DateTime.Today, MIN_DATE, MAX_DATE)
+        Dim dateToday = DateUtility.RoundDate(Today, MIN_DATE, MAX_DATE)
         ' Formatting today and parsing it back makes the result equal to what StringToDate returns
         ' for the displayed text, so _fixedDate and the parsed text compare alike.
         Dim dateTodayString = DateUtility.FormatDate(dateToday, _outputPattern, _outputSeparator)
@@ -1334,7 +1334,7 @@ Public Class BtInputDateBox
         MyBase.Text = DateUtility.FormatDate(numberDate, _outputPattern, _outputSeparator)
         If Not CheckAndFixDisplayText() Then
             ' OCR読取が行われた上でエラーとなるケースは入力可能なフォーマットが違う場合のみであるため、確定状態へ遷移させる必要がない
-            MyBase.Text = DateUtility.FormatDate(DateTime.Today, _outputPattern, _outputSeparator)
+            MyBase.Text = DateUtility.FormatDate(Today, _outputPattern, _outputSeparator)
             ' Arrow-key editing starts from _fixedDate, so it is reset to today as well. Keypad
             ' editing works from the text.
             If DateInputType = Enums.DateInputType.ArrowKeyAndRead Then

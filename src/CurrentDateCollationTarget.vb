@@ -37,10 +37,10 @@ Public Class CurrentDateCollationTarget
     End Sub
 
     ''' <summary>
-    ''' The index is ignored. Date.Today is read on every call, so the value changes after midnight.
+    ''' The index is ignored. Today (the terminal clock) is read on every call, so the value changes after midnight.
     ''' </summary>
     Public Function GetCollationValue(ByVal index As Integer) As Object Implements ICollationTarget.GetCollationValue
-        Return Date.Today
+        Return Today
     End Function
 
     ''' <summary>

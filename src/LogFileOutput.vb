@@ -183,7 +183,7 @@ Public Class LogFileOutput
     ''' <remarks>システムの日付と時刻を元に算出します。</remarks>
     Private Shared Function GetFileNameDate(ByVal btDataFormatControl As BtDataFormatControl) As Date
 
-        Dim outputDate As Date = DateTime.Now
+        Dim outputDate As Date = Now
         Dim currentDateOnly As Date = outputDate.Date
         ' Seconds are dropped, so the comparison with the limit works at minute precision.
         Dim currentTimeOnly As TimeSpan = New TimeSpan(outputDate.Hour, outputDate.Minute, 0)

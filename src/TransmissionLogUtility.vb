@@ -10,7 +10,7 @@ Public Class TransmissionLogUtility
 		Dim logText As New System.Text.StringBuilder
 
 		' ログを作る
-		Dim currentDateTime As Date = Date.Now
+		Dim currentDateTime As Date = Now
 		' The new entry is written first. The date and time text follow the current culture.
 		logText.AppendLine(currentDateTime.ToShortDateString() & vbTab & currentDateTime.ToLongTimeString() & vbTab & log)
 
