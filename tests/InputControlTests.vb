@@ -153,12 +153,12 @@ Public Class InputControlTests
             Assert.Equal("Quantity: 12", status.Text)
             Assert.True(lot.Focused)
 
-            ' Lot: empty is refused; a value goes on to the shelf, which refuses what misses its pattern.
+            ' Lot: empty is refused; a scanned lot goes on to the shelf, which refuses what misses
+            ' its pattern.
             Press(lot, Keys.Enter)
             Assert.True(lot.Focused)
-            lot.Text = "LOT123"
-            Press(lot, Keys.Enter)
-            Assert.True(shelf.Focused)
+            Scan("LOT123", Function() shelf.Focused)
+            Assert.Equal("Lot: LOT123", status.Text)
             shelf.Text = "B12"
             Press(shelf, Keys.Enter)
             Assert.True(shelf.Focused)
