@@ -29,10 +29,10 @@ Public Class ReadableCodeSettings
                 Exit Sub
             End If
 
-            ErrorManager.SetError("読取コード種別の取得に失敗しました。")
+            ErrorManager.SetError("読取コード種別の設定に失敗しました。")
 
         Catch ex As Exception
-            ErrorManager.SetError("読取コード種別の取得に失敗しました。")
+            ErrorManager.SetError("読取コード種別の設定に失敗しました。")
 
         Finally
             Marshal.FreeCoTaskMem(memoryPtr)
@@ -52,7 +52,7 @@ Public Class ReadableCodeSettings
             'プロパティ情報の取得
             Dim result As Integer = Setting.btScanGetProperty(3072UI, memoryPtr)
             If Not result = 0 Then
-                ErrorManager.SetError("読取コード種別の設定に失敗しました。")
+                ErrorManager.SetError("読取コード種別の取得に失敗しました。")
                 Return defaultValue
             End If
 
@@ -64,7 +64,7 @@ Public Class ReadableCodeSettings
             Return defaultValue
 
         Catch ex As Exception
-            ErrorManager.SetError("読取コード種別の設定に失敗しました。")
+            ErrorManager.SetError("読取コード種別の取得に失敗しました。")
             Return defaultValue
         Finally
             Marshal.FreeCoTaskMem(memoryPtr)
