@@ -207,6 +207,7 @@ Public Class BtMasterCheckControl
                 If Not IsNothing(_inputItemKeys(index)) Then
                     RemoveHandler _inputItemKeys(index).AfterReset, _
                         AddressOf _inputLastItemKeys_AfterReset
+                    RemoveHandler _inputItemKeys(index).DataInput, AddressOf _inputLastItemKeys_DataInput
                 End If
             Next
 
@@ -215,6 +216,7 @@ Public Class BtMasterCheckControl
             If Not IsNothing(lastInput) Then
                 AddHandler lastInput.AfterReset, _
                     AddressOf _inputLastItemKeys_AfterReset
+                AddHandler lastInput.DataInput, AddressOf _inputLastItemKeys_DataInput
             End If
         End Set
     End Property
@@ -269,6 +271,7 @@ Public Class BtMasterCheckControl
                 If Not IsNothing(_inputItemKeys(i)) Then
                     RemoveHandler _inputItemKeys(i).AfterReset, _
                         AddressOf _inputLastItemKeys_AfterReset
+                    RemoveHandler _inputItemKeys(i).DataInput, AddressOf _inputLastItemKeys_DataInput
                 End If
             Next
 
@@ -276,13 +279,11 @@ Public Class BtMasterCheckControl
 
             Dim lastInput As BtTextBox = GetLastItemKeyInput()
 
-            ' The handler is added back only when the box just assigned is now the last by
-            ' TabIndex. Setting ItemKeysCount afterwards rebinds it to the last box across all
-            ' slots.
-            If Not IsNothing(lastInput) AndAlso _
-                    Not IsNothing(_inputItemKeys(index)) AndAlso lastInput.Equals(_inputItemKeys(index)) Then
-                AddHandler _inputItemKeys(index).AfterReset, _
+            ' The handlers go to the last box by TabIndex, whichever box was just assigned.
+            If Not IsNothing(lastInput) Then
+                AddHandler lastInput.AfterReset, _
                     AddressOf _inputLastItemKeys_AfterReset
+                AddHandler lastInput.DataInput, AddressOf _inputLastItemKeys_DataInput
             End If
         End Set
     End Property
@@ -2722,6 +2723,10 @@ Public Class BtMasterCheckControl
             RaiseEvent NotExistVoucherInputed(Me, EventArgs.Empty)
             e.Result = False
         End If
+    End Sub
+
+    Private Sub _inputLastItemKeys_DataInput(ByVal sender As Object, ByVal e As DataInputEventArgs)
+        OnInputLastItemKeysDataInput(e)
     End Sub
 
     Private Sub _inputLastItemKeys_AfterReset(ByVal sender As Object, ByVal e As EventArgs)

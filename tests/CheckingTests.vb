@@ -45,12 +45,14 @@ Public Class CheckingTests
 
     <Fact>
     Public Sub CurrentDateAndTimeTargetsCompareWithTheClock()
-        Using dateBox As New BtTextBox With {.Text = Date.Today.ToString("yyyy/MM/dd")}, timeBox As New BtTextBox With {.Text = Date.Now.AddHours(1).ToString("HH:mm")}
+        Using dateBox As New BtTextBox With {.Text = Today.ToString("yyyy/MM/dd")}, timeBox As New BtTextBox With {.Text = "23:59:59"}
             Assert.True(NewCollation(CollationPattern.OneToOne, CurrentDateCollationTarget.GetInstance(), dateBox).Judge())
-            dateBox.Text = Date.Today.AddDays(1).ToString("yyyy/MM/dd")
+            dateBox.Text = Today.AddDays(1).ToString("yyyy/MM/dd")
             Assert.False(NewCollation(CollationPattern.OneToOne, CurrentDateCollationTarget.GetInstance(), dateBox).Judge())
-            ' Less: the entered time is later than the clock.
-            Assert.True(NewCollation(CollationPattern.OneToOne, CurrentTimeCollationTarget.GetInstance(), timeBox, JudgeKind.Less).Judge() OrElse Date.Now.Hour = 23)
+            ' LessOrEqual: the clock is at or before the entered time; Less: strictly before.
+            Assert.True(NewCollation(CollationPattern.OneToOne, CurrentTimeCollationTarget.GetInstance(), timeBox, JudgeKind.LessOrEqual).Judge())
+            timeBox.Text = "00:00"
+            Assert.False(NewCollation(CollationPattern.OneToOne, CurrentTimeCollationTarget.GetInstance(), timeBox, JudgeKind.Less).Judge())
         End Using
     End Sub
 
@@ -126,7 +128,7 @@ Public Class CheckingTests
 
             Dim any As New ComparisonManager(ConditionsEvaluation.Any)
             Assert.False(any.DoJudge())
-            any.AddCondition("2024/13/40", Date.Today, 0, JudgeKind.Match, OperationKind.None, OperationUnit.Day, 0)
+            any.AddCondition("2024/13/40", Today, 0, JudgeKind.Match, OperationKind.None, OperationUnit.Day, 0)
             any.AddCondition(New Object(), "x", 0, JudgeKind.Match, OperationKind.None, OperationUnit.Day, 0)
             Assert.False(any.DoJudge())
             any.AddCondition(check, "0", 0, JudgeKind.Match, OperationKind.None, OperationUnit.Day, 0)
@@ -214,6 +216,225 @@ Public Class CheckingTests
             Assert.Equal(2, DbAccess.SelectCount(screen.DataFormat.PathWindowsLogDataBase, screen.DataFormat.TableName, New List(Of FieldValuePair), False, FilteringMatchType.ExactMatch))
             screen.MasterCheck.ResetCurrentVoucherData()
             Assert.Equal("0/2", screen.ProgressLabel.Text)
+        End Using
+    End Sub
+
+    ''' <summary>A master check over its own boxes (keys 1 to 4, voucher optional) and a fresh master.</summary>
+    Private Class MasterCheckJob
+        Implements IDisposable
+        Public ReadOnly Format As New BtDataFormatControl("CheckRules", "checkrules.csv", False, 0, 0)
+        Public ReadOnly Control As New BtMasterCheckControl()
+        Public ReadOnly Voucher As BtTextBox
+        Public ReadOnly Keys As New List(Of BtTextBox)
+        Public ReadOnly Quantity As New BtTextBox With {.InputMode = InputMode.KeyNumeric}
+        Public ReadOnly Remaining As New BtLabel()
+        Public ReadOnly Progress As New BtLabel()
+        Public ReadOnly Events As New List(Of String)
+
+        ''' <param name="keyTabIndexes">TabIndex of each item key box, in slot order.</param>
+        Public Sub New(withVoucher As Boolean, keyTabIndexes As Integer(), ParamArray rows As String())
+            If withVoucher Then
+                Voucher = New BtTextBox With {.TabIndex = 0}
+                Format.AddLogItem(New LogItemScreenData("作業No.", "Job", "Screen", Voucher, False, False, 0))
+                Control.InputVoucher = Voucher
+                Control.LogVoucherColumnNumber = 0
+            End If
+            Control.ItemKeysCount = keyTabIndexes.Length
+            For i As Integer = 0 To keyTabIndexes.Length - 1
+                Dim box As New BtTextBox With {.TabIndex = keyTabIndexes(i)}
+                Keys.Add(box)
+                Control(i) = box
+                Control.LogItemKeysColumnNumbers(i) = Format.Count
+                Format.AddLogItem(New LogItemScreenData("Key" & i, "Job", "Screen", box, False, False, 0))
+            Next
+            Control.InputQuantityTool = Quantity
+            Control.LogQuantityColumnNumber = Format.Count
+            Format.AddLogItem(New LogItemScreenData("数量", "Job", "Screen", Quantity, False, False, 0))
+            Control.MasterFileName = "checkrules.pkdat"
+            Control.RemainingLabelSettings = Remaining
+            Control.ProcessedItemLabelSettings = Progress
+            Control.SetLogFormat(Format)
+            AddHandler Control.NotExistVoucherInputed, Sub(s, e) Events.Add("voucher")
+            AddHandler Control.NotExistItemInputed, Sub(s, e) Events.Add("item")
+            AddHandler Control.InvalidSequenceInputed, Sub(s, e) Events.Add("sequence")
+            MakeMaster(Format, "checkrules.pkdat", rows)
+            Format.CreateLogFormatInfo()
+            Control.OnFormShown()
+        End Sub
+
+        ''' <summary>Enters the item keys (the last one fires the lookup), then the quantity is written.</summary>
+        Public Function Scan(quantityText As String, ParamArray keyTexts As String()) As Boolean
+            For i As Integer = 0 To keyTexts.Length - 1
+                If Not Enter(Keys(i), keyTexts(i)) AndAlso i = keyTexts.Length - 1 Then Return False
+            Next
+            If quantityText Is Nothing Then Return True
+            Quantity.Text = quantityText
+            If Not Control.CheckInputAllKeys() OrElse Not Format.WriteJobData().IsSuccess Then Return False
+            Control.UpdateLogData()
+            Return True
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            DbAccess.CloseAll()
+            For Each box In Keys
+                box.Dispose()
+            Next
+            If Voucher IsNot Nothing Then Voucher.Dispose()
+            Quantity.Dispose()
+            Remaining.Dispose()
+            Progress.Dispose()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub RemainingIsOrderedLessProcessedSentAndLogged()
+        MessageUtility.DisableMessage = True
+        Using job As New MasterCheckJob(True, {1}, "V1,A,,,,10,2,3", "V1,B,,,,1,0,0")
+            Assert.True(Enter(job.Voucher, "V1"))
+            Assert.Equal("0/2", job.Progress.Text)
+            Assert.True(job.Scan("1", "A"))
+            Assert.True(job.Scan("3", "A"))
+            Assert.True(job.Scan(Nothing, "A"))
+            Assert.Equal("1", job.Remaining.Text)
+            Assert.Equal(1, job.Control.CurrentItemRemaining)
+            ' The log sent: its quantities go to the master's sent count, the log rows go away.
+            job.Control.RefrectSentNum()
+            DbAccess.DeleteRecord(job.Format.PathWindowsLogDataBase, job.Format.TableName, New List(Of FieldValuePair))
+            job.Control.UpdateLogData()
+            Assert.Equal("1", job.Remaining.Text)
+            Assert.True(job.Scan("1", "A"))
+            Assert.Equal("1/2", job.Progress.Text)
+            Assert.Equal(1, job.Control.IncompleteItemsCount)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SequenceAndReconciliationRefuseItems()
+        MessageUtility.DisableMessage = True
+        Using job As New MasterCheckJob(False, {1}, ",A,,,,0,0", ",B,,,,2,0", ",C,,,,1,0")
+            job.Control.IsSequence = True
+            job.Control.IsEnableReconciliation = True
+            Assert.Equal("1/3", job.Progress.Text)
+            Assert.False(job.Scan(Nothing, "C"))
+            Assert.False(job.Scan(Nothing, "A"))
+            Assert.False(job.Scan(Nothing, "X"))
+            Assert.Equal({"sequence", "item", "item"}, job.Events)
+            Assert.True(job.Scan("2", "B"))
+            Assert.True(job.Scan("1", "C"))
+            Assert.Equal("3/3", job.Progress.Text)
+            Assert.False(job.Control.ExistIncompleteData())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CodesEqualToColumnNamesAreValues()
+        MessageUtility.DisableMessage = True
+        Using job As New MasterCheckJob(True, {1}, "field2,A,,,,2,0", "X,field2,,,,1,0")
+            Assert.True(Enter(job.Voucher, "field2"))
+            Assert.Equal("0/1", job.Progress.Text)
+            Assert.True(job.Scan("1", "A"))
+            Assert.True(Enter(job.Voucher, "X"))
+            Assert.True(job.Scan("1", "field2"))
+            Assert.Equal("1/1", job.Progress.Text)
+            job.Control.ResetCurrentVoucherData()
+            Assert.Equal("0/1", job.Progress.Text)
+            Assert.True(Enter(job.Voucher, "field2"))
+            Assert.Equal(1, job.Control.IncompleteItemsCount)
+            Assert.True(job.Scan(Nothing, "A"))
+            Assert.Equal("1", job.Remaining.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LastItemKeyByTabIndexLooksUpAndItemListKeepsItsColumns()
+        MessageUtility.DisableMessage = True
+        ' Slot 1 comes first on the screen, so slot 0 is the last key entered.
+        Using job As New MasterCheckJob(True, {5, 3}, "V1,A,a1,,,4,0", "V1,A,a2,,,2,0"),
+              list As New ItemListScreen()
+            Assert.True(Enter(job.Voucher, "V1"))
+            Assert.True(Enter(job.Keys(1), "a2"))
+            Assert.True(Enter(job.Keys(0), "A"))
+            Assert.Equal("2", job.Remaining.Text)
+            Assert.False(Enter(job.Keys(0), "B"))
+            Assert.Equal({"item"}, job.Events)
+            job.Keys(0).Text = "A"
+            Assert.True(job.Scan("1", "A"))
+            list.SetMasterCheckInfo(job.Format, job.Control)
+            list.SetCurrentItemList("V1")
+            Dim rows = list.ItemTable.OriginalDataSource.Rows
+            Assert.Equal(2, rows.Count)
+            Assert.Equal({"V1", "A", "a1", "", "", "4", "4"}, rows(0).ItemArray.Select(Function(v) v.ToString()).ToArray())
+            Assert.Equal({"V1", "A", "a2", "", "", "2", "1"}, rows(1).ItemArray.Select(Function(v) v.ToString()).ToArray())
+            Assert.Equal("0/2", list.ItemProgressLabel.Text)
+            Assert.Equal("0/1", list.VoucherProgressLabel.Text)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Runs action with messages on, answering each modal message box with the given result;
+    ''' returns how many were shown.
+    ''' </summary>
+    Private Shared Function Answering(result As DialogResult, action As Action) As Integer
+        Dim shown As Integer = 0
+        MessageUtility.DisableMessage = False
+        Try
+            Using timer As New Timer With {.Interval = 100}
+                AddHandler timer.Tick, Sub(s, e)
+                                           For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                               shown += 1
+                                               box.DialogResult = result
+                                           Next
+                                       End Sub
+                timer.Start()
+                action()
+            End Using
+        Finally
+            MessageUtility.DisableMessage = True
+        End Try
+        Return shown
+    End Function
+
+    <Fact>
+    Public Sub RestartQuestionKeepsOrClearsHalfwayItems()
+        MessageUtility.DisableMessage = True
+        Using job As New MasterCheckJob(True, {1}, "V1,A,,,,3,0", "V1,B,,,,2,0")
+            job.Control.RestartMode = RestartMode.ClearItem
+            job.Control.RestartOperationsMessage = "前回の続きから入力しますか？"
+            Assert.True(job.Control.ConfirmRestart())
+            Assert.True(Enter(job.Voucher, "V1"))
+            Assert.True(job.Scan("2", "B"))
+            Assert.True(job.Scan("1", "A"))
+            Assert.True(job.Control.ExistHalfwayItem())
+            Dim kept As Boolean
+            Assert.Equal(1, Answering(DialogResult.Yes, Sub() kept = job.Control.ConfirmRestart()))
+            Assert.True(kept)
+            Assert.Equal(1, Answering(DialogResult.No, Sub() kept = job.Control.ConfirmRestart()))
+            Assert.False(kept)
+            Assert.False(job.Control.ExistHalfwayItem())
+            ' Only the halfway item's rows went: B stays done.
+            Assert.True(Enter(job.Voucher, "V1"))
+            Assert.Equal("1/2", job.Progress.Text)
+            Assert.True(job.Scan(Nothing, "A"))
+            Assert.Equal("3", job.Remaining.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ReceiveListTakesThirtyVouchersAndClears()
+        MessageUtility.DisableMessage = True
+        Using screen As New ReceiveListScreen()
+            For i As Integer = 1 To 30
+                Assert.True(Enter(screen.VoucherBox, "V" & i))
+            Next
+            Assert.True(Enter(screen.VoucherBox, "V30"))
+            Assert.Equal(30, screen.VoucherTable.OriginalDataSource.Rows.Count)
+            Assert.Equal(1, Answering(DialogResult.OK, Sub() Enter(screen.VoucherBox, "V31")))
+            Assert.Equal(30, screen.VoucherTable.OriginalDataSource.Rows.Count)
+            Assert.Equal("V30", screen.VoucherTable.OriginalDataSource.Rows(0)(0))
+            screen.ClearListButton.PerformClick()
+            Assert.Equal(0, screen.VoucherTable.OriginalDataSource.Rows.Count)
+            Assert.True(Enter(screen.VoucherBox, "V31"))
+            Assert.Equal(1, screen.VoucherTable.OriginalDataSource.Rows.Count)
         End Using
     End Sub
 

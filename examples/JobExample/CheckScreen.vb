@@ -89,8 +89,8 @@ Public Class CheckScreen
         manager.AddCondition(Me.CheckedBox, "1", 0, JudgeKind.Match, OperationKind.None, OperationUnit.Day, 0)
         ' The destination side is the one that is greater or less: the due date is today or later,
         ' 18:00 is later than now.
-        manager.AddCondition(Me.DueDateBox, Date.Today, 0, JudgeKind.LessOrEqual, OperationKind.None, OperationUnit.Day, 0)
-        manager.AddCondition(Date.Now.ToString("HH:mm"), New TimeSpan(18, 0, 0), 0, JudgeKind.Greater, OperationKind.None, OperationUnit.Day, 0)
+        manager.AddCondition(Me.DueDateBox, SystemParameterUtility.GetCurrentSystemDate().Date, 0, JudgeKind.LessOrEqual, OperationKind.None, OperationUnit.Day, 0)
+        manager.AddCondition(SystemParameterUtility.GetCurrentSystemTime().ToString("hh\:mm"), New TimeSpan(18, 0, 0), 0, JudgeKind.Greater, OperationKind.None, OperationUnit.Day, 0)
         Return manager
     End Function
 

@@ -22,7 +22,6 @@ Public Class ItemListScreen
         Me.ItemTable.Name = "ItemTable"
         Me.ItemTable.DisplayColumnCount = 7
         Me.ItemTable.RowNumberVisible = False
-        Me.ItemTable.ReadOnly = True
         Me.ItemTable(1) = 110
         Me.ItemTable.ColumnName(1) = "アイテムNo."
         Me.ItemTable(5) = 50

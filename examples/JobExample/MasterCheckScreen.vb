@@ -7,7 +7,7 @@ Public Class MasterCheckScreen
     Inherits BtScreen
 
     Public WithEvents VoucherBox As BtTextBox
-    Public WithEvents ItemBox As BtTextBox
+    Public ItemBox As BtTextBox
     Public WithEvents QuantityBox As BtTextBox
     Public RemainingLabel As BtLabel
     Public ProgressLabel As BtLabel
@@ -90,10 +90,6 @@ Public Class MasterCheckScreen
         Me.DataFormat.CreateLogFormatInfo()
         Me.MasterCheck.ConfirmRestart()
         Me.MasterCheck.OnFormShown()
-    End Sub
-
-    Private Sub ItemBox_DataInput(ByVal sender As Object, ByVal e As DataInputEventArgs) Handles ItemBox.DataInput
-        Me.MasterCheck.OnInputLastItemKeysDataInput(e)
     End Sub
 
     ''' <summary>The quantity completes a record: it is checked, written and counted.</summary>

@@ -31,7 +31,6 @@ Public Class ReceiveListScreen
         Me.VoucherTable.Location = New Point(4, 40)
         Me.VoucherTable.Size = New Size(232, 200)
         Me.VoucherTable.TabStop = False
-        Me.VoucherTable.ReadOnly = True
         Me.ClearListButton.Name = "ClearListButton"
         Me.ClearListButton.Text = "クリア"
         Me.ClearListButton.Location = New Point(4, 248)
