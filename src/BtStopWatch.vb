@@ -419,14 +419,14 @@ Public Class BtStopWatch
         ' GetLogData.
         If _totalSpan = TimeSpan.Zero Then
             ' 加算された時間がない場合、計測開始時間を初期化
-            _startTimeFirst = Date.Now
+            _startTimeFirst = Now
         End If
 
-        _startTime = Date.Now
+        _startTime = Now
 
         ' _stopTime starts equal to the start, so the stop label and the EndTime log show the
         ' start time until the first tick.
-        _stopTime = Date.Now
+        _stopTime = Now
 
         ' 計測(タイマー)開始
         StartTimer()
@@ -463,7 +463,7 @@ Public Class BtStopWatch
 
         _isStarted = False
 
-        _stopTime = Date.Now
+        _stopTime = Now
 
         ' 終了時刻
         If _labelStopTime IsNot Nothing Then
@@ -627,7 +627,7 @@ Public Class BtStopWatch
                 ' while running.
                 If _isStarted = True Then
                     ' 計測中の場合、加算
-                    differentialTime = Date.Now - _startTime + differentialTime
+                    differentialTime = Now - _startTime + differentialTime
                 End If
 
                 ' A clock set backwards can make the span negative; it is logged as zero.
@@ -671,7 +671,7 @@ Public Class BtStopWatch
 
         ' Each tick moves _stopTime to now, so the stop label and the EndTime log follow the clock
         ' while running.
-        _stopTime = DateTime.Now
+        _stopTime = Now
 
         ' 経過時間
         If _labelElapsedTime IsNot Nothing Then

@@ -395,6 +395,16 @@ Public Class SelectionControlTests
             Assert.Equal("00:00:00", watch.GetLogData(StopwatchData.DifferentialTime))
             watch.Clear()
             Assert.Equal("00:00:00", watch.GetLogData(StopwatchData.StartTime))
+
+            ' Times are the terminal's clock.
+            Try
+                TerminalClock.TimeOfDay = New Date(1, 1, 1, 1, 2, 3)
+                watch.Start()
+                Assert.StartsWith("01:02:0", watch.GetLogData(StopwatchData.StartTime))
+                watch.Clear()
+            Finally
+                TerminalClock.TimeOfDay = DateTime.Now
+            End Try
         End Using
     End Sub
 
