@@ -6,6 +6,16 @@ Imports JobExample
 ''' list, search view.
 ''' </summary>
 Public Class CheckingTests
+    Implements IDisposable
+
+    ''' <summary>Message boxes answer with their default button unless a test answers them.</summary>
+    Public Sub New()
+        MessageUtility.DisableMessage = True
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        MessageUtility.DisableMessage = False
+    End Sub
 
 #Region " Collation "
 
@@ -109,6 +119,41 @@ Public Class CheckingTests
         t.Item3.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub CollationJobLogsOkAndNgAndMovesFocusAsTheCodeSays()
+        Using form As New ExampleJobForm()
+            Dim screen = form.Screens.OfType(Of CheckScreen)().Single()
+            DbAccess.CloseAll()
+            File.Delete(screen.DataFormat.PathWindowsLogDataBase)
+            form.Initialize()
+            form.Show()
+            form.ShowJobScreen(form.Screens.IndexOf(screen))
+            Application.DoEvents()
+            Dim press = Sub(box As BtTextBox, text As String)
+                            box.Focus()
+                            box.Text = text
+                            box.BaseTextBox_KeyDown(box, New KeyEventArgs(Keys.Enter))
+                            Application.DoEvents()
+                        End Sub
+            press(screen.RefBox, "A100")
+            Assert.True(screen.InputBox.Focused)
+            press(screen.InputBox, "A100")
+            Assert.Equal({"OK", "1"}, {screen.ResultLabel.Text, screen.CountLabel.Text})
+            Assert.True(screen.InputBox.Focused)
+            Assert.Equal("", screen.InputBox.Text)
+            press(screen.InputBox, "A101")
+            Assert.Equal({"NG", "1"}, {screen.ResultLabel.Text, screen.CountLabel.Text})
+            Assert.True(screen.InputBox.Focused)
+            press(screen.InputBox, "A100")
+            press(screen.InputBox, "A100")
+            Assert.Equal({"OK", "3"}, {screen.ResultLabel.Text, screen.CountLabel.Text})
+            ' The third of three leaves the collation: focus goes on.
+            Assert.False(screen.InputBox.Focused)
+            Dim log = DbAccess.SelectValues(screen.DataFormat.PathWindowsLogDataBase, screen.DataFormat.TableName, New List(Of String) From {"field2", "field3"}, New List(Of FieldValuePair))
+            Assert.Equal({"A100 OK", "A101 NG", "A100 OK", "A100 OK"}, log.Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString() & " " & r(1).ToString()).ToArray())
+        End Using
+    End Sub
+
 #End Region
 
 #Region " Conditions "
@@ -180,7 +225,6 @@ Public Class CheckingTests
 
     ''' <summary>The example's job form with the master check's master made, shown, messages off.</summary>
     Private Shared Function ShowMasterCheck(ParamArray rows As String()) As ExampleJobForm
-        MessageUtility.DisableMessage = True
         Dim form As New ExampleJobForm()
         MakeMaster(form.Screens.OfType(Of MasterCheckScreen)().Single().DataFormat, "check.pkdat", rows)
         form.Initialize()
@@ -288,7 +332,6 @@ Public Class CheckingTests
 
     <Fact>
     Public Sub RemainingIsOrderedLessProcessedSentAndLogged()
-        MessageUtility.DisableMessage = True
         Using job As New MasterCheckJob(True, {1}, "V1,A,,,,10,2,3", "V1,B,,,,1,0,0")
             Assert.True(Enter(job.Voucher, "V1"))
             Assert.Equal("0/2", job.Progress.Text)
@@ -310,7 +353,6 @@ Public Class CheckingTests
 
     <Fact>
     Public Sub SequenceAndReconciliationRefuseItems()
-        MessageUtility.DisableMessage = True
         Using job As New MasterCheckJob(False, {1}, ",A,,,,0,0", ",B,,,,2,0", ",C,,,,1,0")
             job.Control.IsSequence = True
             job.Control.IsEnableReconciliation = True
@@ -328,7 +370,6 @@ Public Class CheckingTests
 
     <Fact>
     Public Sub CodesEqualToColumnNamesAreValues()
-        MessageUtility.DisableMessage = True
         Using job As New MasterCheckJob(True, {1}, "field2,A,,,,2,0", "X,field2,,,,1,0")
             Assert.True(Enter(job.Voucher, "field2"))
             Assert.Equal("0/1", job.Progress.Text)
@@ -347,7 +388,6 @@ Public Class CheckingTests
 
     <Fact>
     Public Sub LastItemKeyByTabIndexLooksUpAndItemListKeepsItsColumns()
-        MessageUtility.DisableMessage = True
         ' Slot 1 comes first on the screen, so slot 0 is the last key entered.
         Using job As New MasterCheckJob(True, {5, 3}, "V1,A,a1,,,4,0", "V1,A,a2,,,2,0"),
               list As New ItemListScreen()
@@ -396,7 +436,6 @@ Public Class CheckingTests
 
     <Fact>
     Public Sub RestartQuestionKeepsOrClearsHalfwayItems()
-        MessageUtility.DisableMessage = True
         Using job As New MasterCheckJob(True, {1}, "V1,A,,,,3,0", "V1,B,,,,2,0")
             job.Control.RestartMode = RestartMode.ClearItem
             job.Control.RestartOperationsMessage = "前回の続きから入力しますか？"
@@ -421,7 +460,6 @@ Public Class CheckingTests
 
     <Fact>
     Public Sub ReceiveListTakesThirtyVouchersAndClears()
-        MessageUtility.DisableMessage = True
         Using screen As New ReceiveListScreen()
             For i As Integer = 1 To 30
                 Assert.True(Enter(screen.VoucherBox, "V" & i))
@@ -435,6 +473,52 @@ Public Class CheckingTests
             Assert.Equal(0, screen.VoucherTable.OriginalDataSource.Rows.Count)
             Assert.True(Enter(screen.VoucherBox, "V31"))
             Assert.Equal(1, screen.VoucherTable.OriginalDataSource.Rows.Count)
+        End Using
+    End Sub
+
+#End Region
+
+#Region " Search view "
+
+    <Fact>
+    Public Sub SearchViewShowsFoundValuesOrSaysNotFound()
+        Dim master As String = DRIVE1 & "searchtest.db"
+        DbAccess.CloseAll()
+        File.Delete(master)
+        DbAccess.CreateTable(master, "htdat", {New FieldTypePair("field1", "text"), New FieldTypePair("field2", "text"), New FieldTypePair("field3", "integer")})
+        DbAccess.InsertRecord(master, "htdat", {New FieldValuePair("field1", "4901"), New FieldValuePair("field2", "ボールペン"), New FieldValuePair("field3", "120")})
+        DbAccess.InsertRecord(master, "htdat", {New FieldValuePair("field1", "4902"), New FieldValuePair("field2", "ノート"), New FieldValuePair("field3", "")})
+        DbAccess.CloseAll()
+        Assert.Null(ErrorManager.GetError())
+        Using screen As New SearchScreen()
+            screen.MasterSearch.MasterDataName = "searchtest.db"
+            Assert.True(Enter(screen.CodeBox, "4901"))
+            Assert.Equal({"ボールペン", "120"}, {screen.NameLabel.Text, screen.PriceLabel.Text})
+            Assert.True(Enter(screen.CodeBox, "4902"))
+            Assert.Equal({"ノート", ""}, {screen.NameLabel.Text, screen.PriceLabel.Text})
+            Assert.False(Enter(screen.CodeBox, "4999"))
+            Assert.Equal({"", ""}, {screen.NameLabel.Text, screen.PriceLabel.Text})
+            screen.MasterSearch.Execute()
+            Assert.Equal("一致するデータが見つかりませんでした。", ErrorManager.GetError())
+            screen.MasterSearch.CloseMasterData()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExtractSplitsTheInputByRangeAndAi()
+        Using screen As New SearchScreen()
+            Assert.True(Enter(screen.LabelCodeBox, "010490123456789410LOT42"))
+            Assert.Equal({"4901234", "04901234567894", "LOT42"}, {screen.MakerLabel.Text, screen.ProductLabel.Text, screen.LotLabel.Text})
+            ' A code without the AI leaves that part empty.
+            Assert.True(Enter(screen.LabelCodeBox, "4900000000000"))
+            Assert.Equal({"0000000", "", ""}, {screen.MakerLabel.Text, screen.ProductLabel.Text, screen.LotLabel.Text})
+            screen.LabelCodeBox.Text = String.Empty
+            screen.Extract.Execute()
+            Assert.Equal("データを入力してください。", ErrorManager.GetError())
+            Assert.Equal({"", "", ""}, {screen.MakerLabel.Text, screen.ProductLabel.Text, screen.LotLabel.Text})
+            ' Too short for the range and the AI: each part is empty, with no message.
+            Assert.True(Enter(screen.LabelCodeBox, "010"))
+            Assert.Equal({"", "", ""}, {screen.MakerLabel.Text, screen.ProductLabel.Text, screen.LotLabel.Text})
         End Using
     End Sub
 
