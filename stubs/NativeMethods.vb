@@ -1,7 +1,7 @@
 ' Stand-in for the Windows CE API calls (coredll.dll) that the program reaches through
 ' NativeMethods: keybd_event, ShowCaret/HideCaret, IsWindowEnabled and the named mutex calls.
 ' coredll.dll can't be had here, so each call does what it does on the device with what Mono
-' offers: keys go through SendKeys, the mutex is a lock file held with flock(2) from libc.
+' offers: keys go to the focused control as key messages, the mutex is a lock file held with flock(2) from libc.
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
@@ -11,6 +11,8 @@ Namespace App.Enums
     Public NotInheritable Class NativeMethods
 
         Private Const KEYEVENTF_KEYUP As Integer = 2
+        Private Const WM_KEYDOWN As Integer = &H100
+        Private Const WM_KEYUP As Integer = &H101
         Private Const ERROR_ALREADY_EXISTS As Integer = 183
         Private Const O_RDWR As Integer = 2
         Private Const O_CREAT As Integer = &H40
@@ -34,8 +36,9 @@ Namespace App.Enums
         End Function
 
         ''' <summary>
-        ''' Synthesises a key stroke for the focused window. Shift (0x10), Ctrl (0x11) and Alt (0x12)
-        ''' are held until their key-up; any other key is sent on its key-down with the held keys.
+        ''' Synthesises a key stroke for the focused control. Shift (0x10), Ctrl (0x11) and Alt (0x12)
+        ''' are held until their key-up. Alt with Down or Up opens or closes a focused combo box's
+        ''' list, as the system does; any other key reaches the focused control as its key message.
         ''' </summary>
         Public Shared Sub keybd_event(ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As Integer)
             Dim isKeyUp As Boolean = (dwFlags And KEYEVENTF_KEYUP) <> 0
@@ -47,15 +50,38 @@ Namespace App.Enums
                 End If
                 Return
             End If
-            If isKeyUp Then
+            Dim target As Control = Nothing
+            For Each openForm As Form In Application.OpenForms
+                target = FindFocused(openForm)
+                If target IsNot Nothing Then Exit For
+            Next
+            If target Is Nothing Then
                 Return
             End If
-            Dim prefix As String = String.Empty
-            If _heldModifiers.Contains(&H10) Then prefix &= "+"
-            If _heldModifiers.Contains(&H11) Then prefix &= "^"
-            If _heldModifiers.Contains(&H12) Then prefix &= "%"
-            SendKeys.Send(prefix & "{" & CType(bVk, Keys).ToString().ToUpperInvariant() & "}")
+            Dim comboBox As ComboBox = TryCast(target, ComboBox)
+            If _heldModifiers.Contains(&H12) AndAlso comboBox IsNot Nothing AndAlso (bVk = Keys.Down OrElse bVk = Keys.Up) Then
+                If Not isKeyUp Then
+                    comboBox.DroppedDown = Not comboBox.DroppedDown
+                End If
+                Return
+            End If
+            Dim keyMessage As Message = Message.Create(target.Handle, If(isKeyUp, WM_KEYUP, WM_KEYDOWN), New IntPtr(bVk), IntPtr.Zero)
+            Dim arguments As Object() = {keyMessage}
+            GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, arguments)
         End Sub
+
+        Private Shared Function FindFocused(ByVal parent As Control) As Control
+            If parent.Focused Then
+                Return parent
+            End If
+            For Each child As Control In parent.Controls
+                Dim found As Control = FindFocused(child)
+                If found IsNot Nothing Then
+                    Return found
+                End If
+            Next
+            Return Nothing
+        End Function
 
         ''' <summary>The desktop edit control draws its own caret while focused.</summary>
         Public Shared Function ShowCaret(ByVal hWnd As IntPtr) As Boolean
