@@ -312,13 +312,13 @@ Partial Public Class BtLr1ConnectionConfirmScreen
         ' 入力された通信先アドレスを取得
         Dim connectionDestination As String = _bdAddressTextBox.Text
         ' 接続
-        Dim connected As Boolean = _btLr1ConnectionController.Connect(connectionDestination)
+        Dim canceled As Boolean = _btLr1ConnectionController.Connect(connectionDestination)
         Dim communicationError As Boolean = ErrorManager.GetCommunicationError()
         ' A save prompt is offered only when Connect returned False and no communication error was
         ' reported, so a communication failure never leads to saving the address.
-        Dim showsMessage As Boolean = Not communicationError And Not connected
+        Dim showsMessage As Boolean = Not communicationError And Not canceled
 
-        If connected Then
+        If canceled Then
             Return
         End If
         ' The addresses are compared upper-cased, so one that differs from the saved one only in

@@ -260,9 +260,9 @@ Public Class BtLr1ConnectionController
     End Function
 
     Public Function Search(searchMax As Integer) As List(Of BluetoothDevice)
-        ' Returns Nothing when another transfer is running. A finished search with no units found
-        ' returns an empty list instead.
-        If Not StartTransmitting() Then Return Nothing
+        ' Returns an empty list when another transfer is running, as a search with no units found
+        ' does.
+        If Not StartTransmitting() Then Return New List(Of BluetoothDevice)
 
         Dim result As New List(Of BluetoothDevice)
         ' SearchCore fills result directly; its return value is ignored.

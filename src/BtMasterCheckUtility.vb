@@ -386,13 +386,9 @@ Public Class BtMasterCheckUtility
     Dim iStatus As UInt32
     Bt.CommLib.Wlan.btWLANGetStatus(iStatus)
     Select Case iStatus
-      ''通信可能な状態：何もしない
-      Case 2UI
-      Case 4UI
-      Case 5UI
-      ' Any status other than 2, 4 or 5 gives up before querying. The flag is raised only in
-      ' Always mode.
-      Case Else
+      ' Status 2, 4 or 5 gives up before querying, as in BtDataFormatControl and
+      ' BtSearchViewMasterControl. The flag is raised only in Always mode.
+      Case 2UI, 4UI, 5UI
         ''通信不可
         If effectiveCommErrDispMode = App.Enums.CommunicationErrorDisplayMode.Always Then
           ''ダイアログ表示は行わない

@@ -1,7 +1,8 @@
 ' Stand-in for the terminal SDK's communication library (Bt.CommLib): WLAN, USB port mode, network
 ' adapter address and file transfer (KProtocol2). The host PC side of file transfer is a folder on
 ' this machine named by BT_HOST_DIR (default /tmp/bt_host); the host is reachable while that folder
-' exists. BT_WLAN_STATUS sets the WLAN status at start (default 0, closed).
+' exists. BT_WLAN_STATUS sets the WLAN status (default 0, closed; the program reads 2, 4 and 5 as
+' out of reach); a new value of the setting is taken at the next call.
 ' RQMgr is in Bt.CommLib.RQMgr.vb, Bluetooth and BiCom in Bt.CommLib.Bluetooth.vb.
 Imports System.IO
 Imports System.Net.NetworkInformation
@@ -14,26 +15,32 @@ Namespace Bt.CommLib
     Public NotInheritable Class Wlan
         Friend Const STATUS_CLOSED As UInteger = 0UI
         Friend Const STATUS_CONNECTED As UInteger = 1UI
-        Private Shared _status As UInteger = InitialStatus()
+        Private Shared _status As UInteger = STATUS_CLOSED
+        Private Shared _setting As String
 
-        Private Shared Function InitialStatus() As UInteger
-            Dim value As UInteger
-            If UInteger.TryParse(Environment.GetEnvironmentVariable("BT_WLAN_STATUS"), value) Then Return value
-            Return STATUS_CLOSED
+        ''' <summary>The status, after taking a changed BT_WLAN_STATUS.</summary>
+        Private Shared Function Status() As UInteger
+            Dim text As String = Environment.GetEnvironmentVariable("BT_WLAN_STATUS")
+            If text <> _setting Then
+                _setting = text
+                If Not UInteger.TryParse(text, _status) Then _status = STATUS_CLOSED
+            End If
+            Return _status
         End Function
 
         Friend Shared ReadOnly Property IsConnected As Boolean
             Get
-                Return _status = STATUS_CONNECTED
+                Return Status() = STATUS_CONNECTED
             End Get
         End Property
 
         Public Shared Function btWLANGetStatus(ByRef status As UInteger) As Integer
-            status = _status
+            status = Wlan.Status()
             Return 0
         End Function
 
         Public Shared Function btWLANOpen() As Integer
+            Status()
             _status = STATUS_CONNECTED
             Return 0
         End Function

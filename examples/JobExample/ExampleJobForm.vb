@@ -20,6 +20,12 @@ Public Class ExampleJobForm
         Me.AddScreen(New SearchScreen())
         Me.AddScreen(New JobDataScreen())
         Me.AddScreen(New JobHistoryScreen())
+        Me.AddScreen(New CommScreen())
+        Me.AddScreen(New RealTimeScreen())
+        Me.AddScreen(New RealTimeHistoryScreen())
+        Me.AddScreen(New RealTimeCheckScreen())
+        Me.AddScreen(New RealTimeReceiveScreen())
+        Me.AddScreen(New Lr1Screen())
     End Sub
 
     Private Sub AddScreen(ByVal screen As BtScreen)
