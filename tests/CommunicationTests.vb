@@ -79,18 +79,6 @@ Public Class CommunicationTests
         Return box.CheckAndFixDisplayText() AndAlso box.EnterData()
     End Function
 
-    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
-        Return DirectCast(parent.Controls.Find(name, True).Single(), T)
-    End Function
-
-    Private Shared Function ShowForm() As ExampleJobForm
-        Dim form As New ExampleJobForm()
-        form.Initialize()
-        form.Show()
-        Application.DoEvents()
-        Return form
-    End Function
-
 #Region " Jobs "
 
     <Fact>
@@ -111,13 +99,21 @@ Public Class CommunicationTests
             screen.SendDataFiles()
             Assert.StartsWith("送信: 0件", screen.ResultLabel.Text)
 
-            For Each name In CommScreen.MasterFiles
-                File.WriteAllText(Path.Combine(HostDir, name), "master " & name)
-            Next
-            screen.ReceiveMasterFiles()
-            Assert.StartsWith("受信: 2件", screen.ResultLabel.Text)
-            Assert.Equal("master items.db", File.ReadAllText(Drive1 & "items.db"))
-            Assert.Equal("master check.pkdat", File.ReadAllText(Drive1 & "check.pkdat"))
+            ' Drive 1's masters are put back afterwards, so later tests and runs read real ones.
+            Dim kept = CommScreen.MasterFiles.ToDictionary(Function(name) name, Function(name) If(File.Exists(Drive1 & name), File.ReadAllBytes(Drive1 & name), Nothing))
+            Try
+                For Each name In CommScreen.MasterFiles
+                    File.WriteAllText(Path.Combine(HostDir, name), "master " & name)
+                Next
+                screen.ReceiveMasterFiles()
+                Assert.StartsWith("受信: 2件", screen.ResultLabel.Text)
+                Assert.Equal("master items.db", File.ReadAllText(Drive1 & "items.db"))
+                Assert.Equal("master check.pkdat", File.ReadAllText(Drive1 & "check.pkdat"))
+            Finally
+                For Each pair In kept
+                    If pair.Value Is Nothing Then File.Delete(Drive1 & pair.Key) Else File.WriteAllBytes(Drive1 & pair.Key, pair.Value)
+                Next
+            End Try
 
             ' No host: three attempts (two retries) logged, the error dialog shown, nothing received.
             Directory.Delete(HostDir, True)

@@ -14,31 +14,7 @@ Public Class InputControlTests
     Private Const OCR_PATTERN As UInteger = &H3101UI
     Private Const READ_FAILED As String = "コードの読取に失敗しました。"
 
-    Private Shared ReadOnly OnKeyDownMethod As MethodInfo = GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic)
-
 #Region " Helpers "
-
-    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
-        Return DirectCast(parent.Controls.Find(name, True).Single(), T)
-    End Function
-
-    ''' <summary>A key pressed on a control, as its window would get it.</summary>
-    Private Shared Sub Press(target As Control, key As Keys)
-        OnKeyDownMethod.Invoke(target, New Object() {New KeyEventArgs(key)})
-        Application.DoEvents()
-    End Sub
-
-    ''' <summary>A line fed to the scanner stand-in; waits until taken() holds.</summary>
-    Private Shared Sub Scan(line As String, taken As Func(Of Boolean))
-        Dim feed As String = If(Environment.GetEnvironmentVariable("BT_SCAN_FEED"), "/tmp/bt_scan_feed.txt")
-        File.AppendAllText(feed, line & vbLf)
-        Dim limit As Date = Date.Now.AddSeconds(5)
-        Do Until taken() OrElse limit < Date.Now
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-        Assert.True(taken(), "scan " & line)
-    End Sub
 
     ''' <summary>A read of several codes landed in the scanner stand-in (scanning enabled).</summary>
     Private Shared Sub Land(line As String)
@@ -63,39 +39,6 @@ Public Class InputControlTests
             Marshal.FreeCoTaskMem(buffer)
         End Try
     End Function
-
-    ''' <summary>
-    ''' Shows message boxes for real and answers each one as it opens, keeping its text, so a modal
-    ''' box never holds a test up.
-    ''' </summary>
-    Private NotInheritable Class MessageCatcher
-        Implements IDisposable
-
-        Public ReadOnly Messages As New List(Of String)
-        Private ReadOnly _answer As DialogResult
-        Private ReadOnly _timer As New Timer With {.Interval = 50}
-        Private ReadOnly _disableMessage As Boolean = MessageUtility.DisableMessage
-
-        Public Sub New(Optional answer As DialogResult = DialogResult.OK)
-            _answer = answer
-            MessageUtility.DisableMessage = False
-            AddHandler _timer.Tick, AddressOf AnswerMessageBoxes
-            _timer.Start()
-        End Sub
-
-        Private Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
-            For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
-                Dim field As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                Messages.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
-                box.DialogResult = _answer
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _timer.Dispose()
-            MessageUtility.DisableMessage = _disableMessage
-        End Sub
-    End Class
 
     ''' <summary>A box on a shown form of its own, focused.</summary>
     Private Shared Function ShowOnForm(box As Control) As Form

@@ -10,55 +10,13 @@ Public Class ProgramJobTests
     Private Const MENU_LOCK As String = "HTApplication_BtTopMenuWindowForm"
     Private Const OUT_OF_RANGE As String = "範囲外の数値です。"
 
-    Private Shared ReadOnly OnKeyDownMethod As MethodInfo = GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic)
-
 #Region " Helpers "
-
-    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
-        Return DirectCast(parent.Controls.Find(name, True).Single(), T)
-    End Function
-
-    ''' <summary>A key pressed on a control, as its window would get it.</summary>
-    Private Shared Sub Press(target As Control, key As Keys)
-        OnKeyDownMethod.Invoke(target, New Object() {New KeyEventArgs(key)})
-        Application.DoEvents()
-    End Sub
 
     ''' <summary>Text typed into a box and ended with Enter.</summary>
     Private Shared Sub TypeIn(box As Control, text As String)
         box.Text = text
         Press(box, Keys.Enter)
     End Sub
-
-    ''' <summary>Answers message boxes as they open, keeping their text, so none holds a test up.</summary>
-    Private NotInheritable Class MessageCatcher
-        Implements IDisposable
-
-        Public ReadOnly Messages As New List(Of String)
-        Public Answer As DialogResult
-        Private ReadOnly _timer As New Timer With {.Interval = 50}
-        Private ReadOnly _disableMessage As Boolean = MessageUtility.DisableMessage
-
-        Public Sub New(Optional answer As DialogResult = DialogResult.OK)
-            Me.Answer = answer
-            MessageUtility.DisableMessage = False
-            AddHandler _timer.Tick, AddressOf AnswerMessageBoxes
-            _timer.Start()
-        End Sub
-
-        Private Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
-            For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
-                Dim field As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                Messages.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
-                box.DialogResult = Answer
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _timer.Dispose()
-            MessageUtility.DisableMessage = _disableMessage
-        End Sub
-    End Class
 
     ''' <summary>Runs an action once on a (modal) form of type T as soon as it shows.</summary>
     Private NotInheritable Class WhenShown(Of T As Form)

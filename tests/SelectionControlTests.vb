@@ -61,61 +61,6 @@ Public Class SelectionControlTests
         Next
     End Sub
 
-    ''' <summary>A code fed to the scanner stand-in; waits until the screen has taken it.</summary>
-    Private Shared Sub Scan(code As String, taken As Func(Of Boolean))
-        Dim feed As String = If(Environment.GetEnvironmentVariable("BT_SCAN_FEED"), "/tmp/bt_scan_feed.txt")
-        File.AppendAllText(feed, code & vbLf)
-        Dim limit As Date = Date.Now.AddSeconds(5)
-        Do Until taken() OrElse limit < Date.Now
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-        Assert.True(taken(), "scan " & code)
-    End Sub
-
-    ''' <summary>
-    ''' Shows message boxes for real and closes each one as it opens, keeping its text, so a
-    ''' modal box never holds a test up.
-    ''' </summary>
-    Private NotInheritable Class MessageCatcher
-        Implements IDisposable
-
-        Public ReadOnly Messages As New List(Of String)
-        Private ReadOnly _timer As New Timer With {.Interval = 50}
-        Private ReadOnly _disableMessage As Boolean = MessageUtility.DisableMessage
-
-        Public Sub New()
-            MessageUtility.DisableMessage = False
-            AddHandler _timer.Tick, AddressOf CloseMessageBoxes
-            _timer.Start()
-        End Sub
-
-        Private Sub CloseMessageBoxes(sender As Object, e As EventArgs)
-            For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
-                Dim field As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                Messages.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
-                box.Close()
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _timer.Dispose()
-            MessageUtility.DisableMessage = _disableMessage
-        End Sub
-    End Class
-
-    Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
-        Return DirectCast(parent.Controls.Find(name, True).Single(), T)
-    End Function
-
-    Private Shared Function ShowForm() As ExampleJobForm
-        Dim form As New ExampleJobForm()
-        form.Initialize()
-        form.Show()
-        Application.DoEvents()
-        Return form
-    End Function
-
     Private Shared Function ShowScreen(Of T As BtScreen)(form As ExampleJobForm) As T
         Dim screen As T = form.Screens.OfType(Of T)().Single()
         form.ShowJobScreen(form.Screens.IndexOf(screen))

@@ -1,9 +1,5 @@
 Public Class StartTests
 
-    Private Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
-        Return DirectCast(parent.Controls.Find(name, True).Single(), T)
-    End Function
-
     <Fact>
     Public Sub TopMenuShowsItsScreenAfterStart()
         Using form As New BtTopMenuWindowForm()
