@@ -112,19 +112,6 @@ Namespace Bt.CommLib
             Return dir
         End Function
 
-        ''' <summary>Maps a terminal path (\FlashDisk\..., or drive form 1:, 2:, 5:) to a path here.</summary>
-        Friend Shared Function LocalPath(terminalPath As String) As String
-            Dim p As String = terminalPath
-            If p.StartsWith("1:") Then
-                p = "\FlashDisk\BT_FILES\drv1\" & p.Substring(2)
-            ElseIf p.StartsWith("2:") Then
-                p = "\RamDisk\BT_FILES\drv2\" & p.Substring(2)
-            ElseIf p.StartsWith("5:") Then
-                p = "\SDCard\BT_FILES\drv5\" & p.Substring(2)
-            End If
-            Return p.Replace("\"c, "/"c)
-        End Function
-
         Private Shared Function HostPath(remoteName As String) As String
             Return Path.Combine(HostDirectory(), remoteName.Replace("\"c, "/"c).TrimStart("/"c))
         End Function
@@ -153,11 +140,11 @@ Namespace Bt.CommLib
         End Function
 
         Public Shared Function btComm2PutFile(localFile As StringBuilder, remoteFile As StringBuilder, timeout As UInteger) As Integer
-            Return Copy(LocalPath(localFile.ToString()), HostPath(remoteFile.ToString()))
+            Return Copy(FileLib.SQLite.MapPath(localFile.ToString()), HostPath(remoteFile.ToString()))
         End Function
 
         Public Shared Function btComm2GetFile(remoteFile As StringBuilder, localFile As StringBuilder, timeout As UInteger) As Integer
-            Return Copy(HostPath(remoteFile.ToString()), LocalPath(localFile.ToString()))
+            Return Copy(HostPath(remoteFile.ToString()), FileLib.SQLite.MapPath(localFile.ToString()))
         End Function
 
         Private Shared Function Copy(source As String, destination As String) As Integer

@@ -16,7 +16,7 @@ Namespace Bt.FileLib
         Public Shared Function btIniWriteString(ByVal section As StringBuilder, ByVal key As StringBuilder,
                                                 ByVal value As StringBuilder, ByVal file As StringBuilder) As Integer
             Try
-                Dim path As String = ToLocalPath(file.ToString())
+                Dim path As String = SQLite.MapPath(file.ToString())
                 Dim lines As New List(Of String)
                 If IO.File.Exists(path) Then
                     lines.AddRange(IO.File.ReadAllLines(path, Encoding.UTF8))
@@ -61,7 +61,7 @@ Namespace Bt.FileLib
 
         ''' <summary>Reads an INI file into section -> (key -> value), names case-insensitive; Nothing when the file is missing.</summary>
         Friend Shared Function ReadFile(ByVal file As String) As Dictionary(Of String, Dictionary(Of String, String))
-            Dim path As String = ToLocalPath(file)
+            Dim path As String = SQLite.MapPath(file)
             If Not IO.File.Exists(path) Then Return Nothing
             Dim result As New Dictionary(Of String, Dictionary(Of String, String))(StringComparer.OrdinalIgnoreCase)
             Dim current As Dictionary(Of String, String) = Nothing
@@ -79,11 +79,6 @@ Namespace Bt.FileLib
                 End If
             Next
             Return result
-        End Function
-
-        ''' <summary>\FlashDisk\x.ini -> /FlashDisk/x.ini.</summary>
-        Friend Shared Function ToLocalPath(ByVal windowsPath As String) As String
-            Return windowsPath.Replace("\"c, "/"c)
         End Function
 
     End Class

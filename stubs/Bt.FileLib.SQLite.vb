@@ -41,7 +41,7 @@ Namespace Bt.FileLib
         Private Shared ReadOnly _cmds As New Dictionary(Of Integer, Cmd)
         Private Shared _nextHandle As Integer = 1
 
-        ''' <summary>A device path (Windows form or drive form) as a path on this machine.</summary>
+        ''' <summary>A device path (Windows form or drive form) as a path on this machine; the INI and file transfer stand-ins use it too.</summary>
         Friend Shared Function MapPath(ByVal devicePath As String) As String
             Dim p As String = devicePath
             Dim m As Match = Regex.Match(p, "^([125]):[\\/]*")
