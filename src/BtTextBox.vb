@@ -1296,7 +1296,7 @@ Public Class BtTextBox
             End If
 
             ' 空禁止チェック
-            If _isEmptyProhibited AndAlso Text = String.Empty Then
+            If _isEmptyProhibited AndAlso checkTarget = String.Empty Then
                 Return False
             End If
         End If

@@ -183,6 +183,16 @@ Public Class InputControlTests
         End Using
     End Sub
 
+    ''' <summary>A record's value is checked itself, not the box's text: empty is refused while the box shows a code.</summary>
+    <Fact>
+    Public Sub EmptyValueIsRefusedWhateverTheBoxShows()
+        Using box As BtTextBox = NewCheckedBox(InputMode.KeyAlphanumeric, "")
+            box.Text = "4902"
+            Assert.False(box.CheckValidInput(""))
+            Assert.True(box.CheckValidInput("4902"))
+        End Using
+    End Sub
+
     <Theory>
     <InlineData("111", DialogResult.Yes, True, True)>
     <InlineData("111", DialogResult.No, True, False)>

@@ -151,6 +151,18 @@ Public Class SelectionControlTests
             Assert.Equal("", quantity.Text)
             Assert.Equal({"SATO,02,3,4901,りんご,3", "SATO,02,3,4903,ぶどう,1"}, ReadRecords(screen.DataFormat))
 
+            ' An item left by Down without its lookup is refused empty before the write.
+            item.Text = "4902"
+            Press(form, Keys.Down)
+            Assert.True(quantity.Focused, "quantity focused")
+            quantity.Text = "5"
+            Press(form, Keys.Enter)
+            Assert.Equal({"品目のデータが不正です。入力データを確認してください。"}, catcher.Messages)
+            Assert.Equal(2, ReadRecords(screen.DataFormat).Length)
+            catcher.Messages.Clear()
+            quantity.Text = ""
+            item.Focus()
+
             ' An unknown item is refused with its message; nothing is counted or recorded.
             item.Text = "9999"
             Press(form, Keys.Enter)
