@@ -156,14 +156,18 @@ Public Class ProgramJobTests
                 Next
 
                 Dim reopened As String() = Nothing
+                Dim placed As Point
                 Using driver As New WhenShown(Of BtEnvironmentSettingsForm)(
                     Sub(form)
                         reopened = Shown(form)
+                        placed = form.Location
                         Press(form, Keys.F1)
                     End Sub)
                     configuration.PerformClick()
                 End Using
                 Assert.Equal(New String() {"最も明るい", "60", "10", "大", "小"}, reopened)
+                ' Reopened where the form places itself, not cascaded by the desktop.
+                Assert.Equal(New Point(-1, -1), placed)
             End Using
         Finally
             before.Restore()
