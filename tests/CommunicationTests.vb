@@ -139,9 +139,10 @@ Public Class CommunicationTests
         Assert.Null(ErrorManager.GetError())
     End Sub
 
-    ''' <summary>The real-time host: rtdata for RealTimeScreen's records, pkmaster, and items.db's htdat.</summary>
+    ''' <summary>The real-time host: rtdata and rtcheck for the screens' records, pkmaster, and items.db's htdat.</summary>
     Private Shared Sub MakeHost()
         MakeTable(HostDb, "rtdata", {"code", "qty", "date"})
+        MakeTable(HostDb, "rtcheck", {"voucher", "item", "qty"})
         MakeTable(HostDb, "pkmaster", {"voucher", "item", "qty", "done"}, {"V1", "A1", "2", "0"}, {"V1", "A2", "1", "0"}, {"V2", "B1", "3", "0"})
         MakeTable(HostItems, "htdat", {"field1", "field2", "field3"}, {"4901", "りんご", "120"}, {"4902", "みかん", "80"})
     End Sub
@@ -190,7 +191,7 @@ Public Class CommunicationTests
     End Sub
 
     <Fact>
-    Public Sub RealTimeMasterCheckFetchesAVoucherAndTheReceiveListFetchesSeveral()
+    Public Sub RealTimeMasterCheckFetchesAVoucherSendsItsChecksAndTheReceiveListFetchesSeveral()
         MakeHost()
         DbAccess.CloseAll()
         File.Delete(PathUtility.Combine(Drive1, "__data_RealTimeCheck.dat"))
@@ -215,6 +216,24 @@ Public Class CommunicationTests
             Assert.Equal("2", screen.RemainingLabel.Text)
             Assert.False(Enter(screen.ItemBox, "B1"))
             Assert.False(Enter(screen.VoucherBox, "V9"))
+
+            ' Checked records go to the host and count as sent; out of reach, one is kept here and
+            ' goes with the next record, still counted.
+            Dim kept = PathUtility.Combine(Drive1, "__data_RealTimeCheck.dat")
+            Assert.True(Enter(screen.VoucherBox, "V2"))
+            For Each status In {"0", "2", "0"}
+                Environment.SetEnvironmentVariable("BT_WLAN_STATUS", status)
+                Assert.True(Enter(screen.ItemBox, "B1"))
+                Enter(screen.QuantityBox, "1")
+                If status = "2" Then
+                    Assert.Single(Rows(kept, "JobData"))
+                    Assert.Equal("1", screen.RemainingLabel.Text)
+                End If
+            Next
+            Assert.Equal(2, _errorDialogs)
+            Assert.Equal({"V2|B1|1", "V2|B1|1", "V2|B1|1"}, Rows(HostDb, "rtcheck"))
+            Assert.Empty(Rows(kept, "JobData"))
+            Assert.Equal("0", screen.RemainingLabel.Text)
         End Using
     End Sub
 

@@ -1,8 +1,10 @@
 ''' <summary>
 ''' Master check in real-time mode (PLAN L11): a voucher's items are fetched from the host table
 ''' pkmaster (voucher, item, order count, processed count) when the voucher is entered, then
-''' checked item by item; each checked quantity goes to __data_RealTimeCheck.dat. A communication
-''' error shows the error dialog. RealTimeReceiveScreen receives several vouchers' lists at once.
+''' checked item by item; each checked quantity goes to the host table rtcheck and is counted as
+''' sent, or stays in __data_RealTimeCheck.dat when the host is out of reach and goes with the next
+''' record. A communication error shows the error dialog. RealTimeReceiveScreen receives several
+''' vouchers' lists at once.
 ''' </summary>
 Public Class RealTimeCheckScreen
     Inherits BtScreen
@@ -39,7 +41,9 @@ Public Class RealTimeCheckScreen
         Me.QuantityBox = New BtTextBox()
         Me.RemainingLabel = New BtLabel()
         Me.MasterCheck = New BtMasterCheckControl()
-        _dataFormat = New BtDataFormatControl("RealTimeCheck", "rtcheck.csv", False, 0, 0)
+        _dataFormat = New BtDataFormatControl("RealTimeCheck", "rtcheck", False, 0, 0)
+        _dataFormat.OutputDestination = DataLocation.Remote
+        _dataFormat.OutputToLocalWhenError = True
         _masterInfo = New UserMasterDataInformation() With {.UserMasterTableName = "pkmaster", .VoucherFieldIndex = 0, .OrderNumFieldIndex = 2, .ProcessedNumFieldIndex = 3}
         _masterInfo(0) = 1
         Me.SuspendLayout()
@@ -88,15 +92,31 @@ Public Class RealTimeCheckScreen
         Me.MasterCheck.OnFormShown()
     End Sub
 
-    ''' <summary>The quantity completes a record: it is checked, written and counted.</summary>
+    ''' <summary>The quantity completes a record: it is checked, written to the host (or kept here) and counted.</summary>
     Private Sub QuantityBox_DataInput(ByVal sender As Object, ByVal e As DataInputEventArgs) Handles QuantityBox.DataInput
-        If Not Me.MasterCheck.CheckInputAllKeys() OrElse Not _dataFormat.WriteJobData().IsSuccess Then
-            Dim message As String = ErrorManager.GetError()
-            If message <> Nothing Then MessageUtility.ShowMessage(message)
-            e.Result = False
+        If Not Me.MasterCheck.CheckInputAllKeys() Then
+            ShowError(e)
             Return
         End If
+        Dim result As WriteJobDataResult = _dataFormat.WriteJobData()
+        Dim form As BtForm = CType(Me.FindForm(), BtForm)
+        ' Records kept here earlier that reached the host with this one are counted as sent and removed.
+        If 0 <= result.SentDataMaxRowId Then
+            form.ReflectMasterCheckSentNum(result.SentDataMaxRowId)
+            _dataFormat.DeleteJobData(result.SentDataMaxRowId)
+        End If
+        If result.IsSuccess AndAlso result.WriteLocation = DataLocation.Remote Then
+            form.ReflectMasterCheckSentNumByRealTime()
+        End If
+        CommScreen.ShowCommunicationError()
         Me.UpdateLogData()
+        If Not result.IsSuccess Then ShowError(e)
+    End Sub
+
+    Private Shared Sub ShowError(ByVal e As DataInputEventArgs)
+        Dim message As String = ErrorManager.GetError()
+        If message <> Nothing Then MessageUtility.ShowMessage(message)
+        e.Result = False
     End Sub
 
     Private Sub QuantityBox_FocusTransitionRequested(ByVal sender As Object, ByVal e As FocusCancelEventArgs) Handles QuantityBox.FocusTransitionRequested
