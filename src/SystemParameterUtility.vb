@@ -153,7 +153,7 @@ Public Class SystemParameterUtility
 
         ' Room for 17 UTF-16 characters (34 bytes), including the terminating null. A match is a
         ' substring test, so any model string that contains BT_W370_TYPE returns True.
-        ptr = Runtime.InteropServices.Marshal.AllocCoTaskMem(17 * System.Runtime.InteropServices.Marshal.SizeOf(GetType(Char)))
+        ptr = Runtime.InteropServices.Marshal.AllocCoTaskMem(17 * System.Text.UnicodeEncoding.CharSize)
         errorCode = Bt.SysLib.Terminal.btGetHandyParameter(1, ptr)
         tmp = Runtime.InteropServices.Marshal.PtrToStringUni(ptr)
         System.Runtime.InteropServices.Marshal.FreeCoTaskMem(ptr)
@@ -174,8 +174,7 @@ Public Class SystemParameterUtility
         Const NAMESIZE As Integer = 32
 
         ptr = Runtime.InteropServices.Marshal.AllocCoTaskMem((NAMESIZE + 1) * _
-                                                             System.Runtime.InteropServices.Marshal.SizeOf( _
-                                                             GetType(Char)))
+                                                             System.Text.UnicodeEncoding.CharSize)
         errorCode = Bt.SysLib.Terminal.btGetHandyParameter(2, _
                                                            ptr)
         result = Runtime.InteropServices.Marshal.PtrToStringUni(ptr)
@@ -216,8 +215,7 @@ Public Class SystemParameterUtility
         Const NAMESIZE As Integer = 32
 
         ptr = Runtime.InteropServices.Marshal.AllocCoTaskMem((NAMESIZE + 1) * _
-                                                             System.Runtime.InteropServices.Marshal.SizeOf( _
-                                                             GetType(Char)))
+                                                             System.Text.UnicodeEncoding.CharSize)
         errorCode = Bt.SysLib.Terminal.btGetHandyParameter(4, _
                                                            ptr)
         result = Runtime.InteropServices.Marshal.PtrToStringUni(ptr)
