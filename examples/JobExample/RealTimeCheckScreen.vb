@@ -99,14 +99,14 @@ Public Class RealTimeCheckScreen
             Return
         End If
         Dim result As WriteJobDataResult = _dataFormat.WriteJobData()
-        Dim form As BtForm = CType(Me.FindForm(), BtForm)
-        ' Records kept here earlier that reached the host with this one are counted as sent and removed.
+        ' Records kept here earlier that reached the host with this one are counted as sent and
+        ' removed. Only this screen's master check counts them: the other screens keep their own logs.
         If 0 <= result.SentDataMaxRowId Then
-            form.ReflectMasterCheckSentNum(result.SentDataMaxRowId)
+            Me.ReflectMasterCheckSentNum(result.SentDataMaxRowId)
             _dataFormat.DeleteJobData(result.SentDataMaxRowId)
         End If
         If result.IsSuccess AndAlso result.WriteLocation = DataLocation.Remote Then
-            form.ReflectMasterCheckSentNumByRealTime()
+            Me.ReflectMasterCheckSentNumByRealTime()
         End If
         CommScreen.ShowCommunicationError()
         Me.UpdateLogData()
