@@ -512,6 +512,10 @@ Public Class BtDataFormatControl
         If HasLogDatabase() = True Then
             If Not IsFormatChanged() Then Return isBackup
             isBackup = CreateBackupFile(BACKUP_PREFIX_NAME_LOGFORMATCHANGED)
+            If Not isBackup Then
+                ErrorManager.SetError("出力データのフォーマット情報の作成に失敗しました。")
+                Return isBackup
+            End If
         End If
 
         ' All four tables are dropped before any is created, so the new job tables take the
