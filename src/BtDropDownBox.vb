@@ -848,6 +848,7 @@ Public Class BtDropDownBox
                     ' 入力の受付とプルダウンへの移動を実行する
                     NativeMethods.keybd_event(&H12, 0&, 0&, 0&)
                     NativeMethods.keybd_event(&H28, 0&, 0&, 0&)
+                    NativeMethods.keybd_event(&H28, 0&, &H2, 0&)
                     NativeMethods.keybd_event(&H12, 0&, &H2, 0&)
 
                 Else
