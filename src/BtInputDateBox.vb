@@ -545,6 +545,7 @@ Public Class BtInputDateBox
         ' The log always uses the common date format, whatever the output pattern. Text that does
         ' not parse logs today.
         Dim logData As String = DateUtility.FormatCommonDate(StringToDate(Text))
+        ErrorManager.GetError()
         Return logData
     End Function
     ''' <summary>
