@@ -272,7 +272,7 @@ Public Class BtInputItemCountControl
 
     Private Sub UpdateNumberInput(btTextBox As BtTextBox, newValue As String)
 
-        btTextBox.Text = String.Format("{0:f" + btTextBox.DecimalPlaces.ToString(System.Globalization.CultureInfo.InvariantCulture) + "}", newValue)
+        btTextBox.Text = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:f" + btTextBox.DecimalPlaces.ToString(System.Globalization.CultureInfo.InvariantCulture) + "}", Decimal.Parse(newValue, System.Globalization.CultureInfo.InvariantCulture))
         btTextBox.SelectAll()
     End Sub
 
