@@ -1364,12 +1364,13 @@ Public Class BtMasterCheckControl
     ''' </summary>
     Public Sub CloseMasterCheckData() Implements IMasterCheckDataOwnerControl.CloseMasterCheckData
         ' マスタファイルが無いなら、クローズする必要無し
-        If String.IsNullOrEmpty(_masterFileName) Then
+        Dim masterFilePath As String = GetMasterFilePath()
+        If String.IsNullOrEmpty(masterFilePath) Then
             Return
         End If
 
-        ' Skipped when no master file name is set.
-        DbAccess.Close(GetMasterFilePath())
+        ' Skipped when no master file path is available.
+        DbAccess.Close(masterFilePath)
     End Sub
 #End Region  '  終了処理
 
