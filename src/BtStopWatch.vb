@@ -636,6 +636,11 @@ Public Class BtStopWatch
                     differentialTime = TimeSpan.Zero
                 End If
 
+                If 1 <= differentialTime.Days Then
+                    ' 上限に達する場合
+                    differentialTime = _elapsedTimeUpperLimit
+                End If
+
                 ' The span is wrapped in a Date so the same formatter as the start and end times
                 ' can be used. The date part is today and only carries the time.
                 Dim fixedDifferentialTime As Date = New Date(Now.Year, Now.Month, Now.Day, differentialTime.Hours, differentialTime.Minutes, differentialTime.Seconds)
