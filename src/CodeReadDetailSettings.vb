@@ -924,9 +924,13 @@ Public Class CodeReadDetailSettings
 
         Try
             ' This is a read-modify-write like the GS1-128 setter, but no range correction is
-            ' applied. If the read fails, a default structure with only the separator filled in is
-            ' written.
+            ' applied. If the read fails, its error is kept and nothing is written.
             Dim settings = GetCompositeSettings()
+            Dim readError As String = ErrorManager.GetError()
+            If readError <> Nothing Then
+                ErrorManager.SetError(readError)
+                Return
+            End If
             settings.separator = separator
 
             ptr_setting = Runtime.InteropServices.Marshal.AllocCoTaskMem(Runtime.InteropServices.Marshal.SizeOf(settings))
