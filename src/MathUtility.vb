@@ -129,7 +129,7 @@ Public Class MathUtility
         End If
 
         Try
-            Return Integer.Parse(targetString, Globalization.CultureInfo.InvariantCulture)
+            Return CInt(Fix(Decimal.Parse(targetString, Globalization.CultureInfo.InvariantCulture)))
         Catch ex As Exception
             ErrorManager.SetError(MessageResources.ERROR_CONVERTSTRINGTONUMERIC)
             Return 0
@@ -208,12 +208,12 @@ Public Class MathUtility
 
         Dim decimalPart As String = String.Empty
         If decimalIndex <> -1 Then
-            ' String.Format without a provider takes the thousands separator from the current
-            ' culture.
-            result = String.Format(FORMAT_THOUSANDS_SEPARATOR, ParseToDecimal(decimalText.Substring(0, decimalIndex)))
+            ' String.Format uses the invariant culture, so the thousands separator is always a
+            ' comma.
+            result = String.Format(Globalization.CultureInfo.InvariantCulture, FORMAT_THOUSANDS_SEPARATOR, ParseToDecimal(decimalText.Substring(0, decimalIndex)))
             decimalPart = decimalText.Substring(decimalIndex)
         Else
-            result = String.Format(FORMAT_THOUSANDS_SEPARATOR, ParseToDecimal(decimalText))
+            result = String.Format(Globalization.CultureInfo.InvariantCulture, FORMAT_THOUSANDS_SEPARATOR, ParseToDecimal(decimalText))
         End If
 
         '符号が指定されていた場合は数値が0でも符号を付加する。
