@@ -306,7 +306,7 @@ Public Class MessageResources
     ''' <summary>
     ''' システム設定画面で、読取時操作音設定の取得時に発生するエラーメッセージ
     ''' </summary>
-    Public Const ERROR_GET_BUZZER_SETTINGS As String = "バックライト設定の取得に失敗しました。"
+    Public Const ERROR_GET_BUZZER_SETTINGS As String = "読取時の音量設定の取得に失敗しました。"
 
     ''' <summary>
     ''' システム設定画面で、システムパラメーター画面を開いた時にキー操作音時に発生するエラーメッセージ
