@@ -128,7 +128,7 @@ Public Class ReadResultProcessor
             Dim qrReportInfo As New BT_SCAN_QR_REPORT()
             Dim resultCode As Integer = btScanGetData(CType(count, UInteger), data, reportInfo, qrReportInfo)
             If resultCode <> 0 Then
-                Exit For
+                Return False
             End If
             Dim forSearchingCharacterCode As Byte() = StringUtility.ConvertControlCharacter(data)
             If IsNothing(forSearchingCharacterCode) Then
