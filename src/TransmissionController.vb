@@ -88,8 +88,8 @@ Public Class TransmissionController
 			Return False
 		End If
 
-		' Only Connect clears the shared cancel flag. After a Cancel, Disconnect, PutFile and
-		' GetFile exit without any attempt until the next Connect.
+		' Only Connect clears the shared cancel flag. After a Cancel, PutFile and GetFile exit
+		' without any attempt and Disconnect makes only one attempt until the next Connect.
 		_isCancelled = False
 
 		' 接続処理
@@ -193,7 +193,7 @@ Public Class TransmissionController
 
 		Dim isDisconnectSuccessful As Boolean = False
 		For i As Integer = 0 To retryCount
-			If _isCancelled Then
+			If _isCancelled AndAlso i > 0 Then
 				Exit For
 			End If
 			If DisconnectCore(timeout) Then
