@@ -20,7 +20,7 @@ Public Class TransmissionLogUtility
 		'既存のログを2件目以降として100件目まで展開
 		Try
 			' A missing or unreadable file is ignored, so only the new entry is written.
-			Using sr As System.IO.StreamReader = System.IO.File.OpenText(fname)
+			Using sr As New System.IO.StreamReader(fname, System.Text.Encoding.Default)
 				' Up to 99 old lines follow, 100 in all. A message with line breaks uses more than
 				' one of these lines.
 				For i As Integer = 2 To 100
