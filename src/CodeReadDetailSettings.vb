@@ -844,10 +844,14 @@ Public Class CodeReadDetailSettings
 
         Try
             ' The whole GS1-128 parameter block is written back, so the current block is fetched
-            ' first and only the separator is changed. If the fetch fails, the block comes back
-            ' with zero fields. The range checks below then turn min 0 into 1 and max 0 into 100
-            ' before the write.
+            ' first and only the separator is changed. If the fetch fails, its error is kept and
+            ' nothing is written.
             Dim settings = GetGS1128CodeSettings()
+            Dim readError As String = ErrorManager.GetError()
+            If readError <> Nothing Then
+                ErrorManager.SetError(readError)
+                Return
+            End If
             ' 無変換で作り直すと開始・終了コードの設定値が不正値であった場合、設定できなくなってしまう
             ' そのため、不正な範囲の値である場合にデフォルト値を設定する
             If MIN_GS1128_MIN > settings.min OrElse settings.min > MAX_GS1128_MIN Then
