@@ -167,7 +167,7 @@ Public Class ReadResultProcessor
             Dim qrReportInfo As New BT_SCAN_QR_REPORT()
             Dim resultCode As Integer = btScanGetData(CType(count, UInteger), data, reportInfo, qrReportInfo)
             If resultCode <> 0 Then
-                Exit For
+                Return False
             End If
 
             ' In linked mode every code must carry link information, or the whole scan fails.
