@@ -86,6 +86,53 @@ Public Class JobDataTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FormatChangeKeepsTheRecordsWhenTheBackupCopyFails()
+        Dim format = NewFormat("JobDataBackup", "backup.csv")
+        Using box As New BtTextBox With {.Name = "Code", .Text = "A-001"}, quantity As New BtTextBox With {.Name = "Quantity", .Text = "5"},
+              label As New BtLogCountLabel()
+            format.AddLogItem(New LogItemScreenData("コード", "Job", "Screen1", box, False, False, 0))
+            format.CreateLogFormatInfo()
+            Assert.True(format.WriteJobData().IsSuccess)
+
+            ' A backup of the same name already stands for each second the change may run in.
+            Dim takenNames As New List(Of String)
+            For second As Integer = -1 To 30
+                Dim stamp As String = TerminalClock.Now.AddSeconds(second).ToString("yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
+                takenNames.Add("\FlashDisk\BT_FILES\drv1\_other__data_JobDataBackup_" & stamp & ".dat")
+                File.WriteAllText(takenNames.Last(), "")
+            Next
+            Try
+                Dim changed As New BtDataFormatControl("JobDataBackup", "backup.csv", False, 0, 0)
+                changed.AddLogItem(New LogItemScreenData("コード", "Job", "Screen1", box, False, False, 0))
+                changed.AddLogItem(New LogItemScreenData("数量", "Job", "Screen1", quantity, False, False, 0))
+                Assert.False(changed.CreateLogFormatInfo())
+                Assert.Equal("出力データのフォーマット情報の作成に失敗しました。", ErrorManager.GetError())
+                label.SetLogFormat(format)
+                label.UpdateLogCount()
+                Assert.Equal("1", label.Text)
+            Finally
+                takenNames.ForEach(Sub(name) File.Delete(name))
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DateBoxIsWrittenAndItsLogValueLeavesNoError()
+        Dim format = NewFormat("JobDataDate", "date.csv")
+        Using box As New BtInputDateBox With {.Name = "Day", .Text = "2025/01/31"}
+            format.AddLogItem(New LogItemScreenData("日付", "Job", "Screen1", box, False, False, 0))
+            format.CreateLogFormatInfo()
+            Assert.True(format.WriteJobData().IsSuccess)
+            Assert.Null(ErrorManager.GetError())
+
+            ' Half-typed text logs today, with no error left behind for the next check.
+            CType(box, Control).Text = "2025/1"
+            Assert.Equal(DateUtility.FormatCommonDate(TerminalClock.Today), box.GetLogData(0))
+            Assert.Null(ErrorManager.GetError())
+        End Using
+    End Sub
+
     <Theory>
     <InlineData(LogSeparatorType.Comma, ",")>
     <InlineData(LogSeparatorType.Tab, vbTab)>

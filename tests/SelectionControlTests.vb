@@ -358,8 +358,12 @@ Public Class SelectionControlTests
                 TerminalClock.TimeOfDay = New Date(1, 1, 1, 1, 2, 3)
                 watch.Start()
                 Assert.StartsWith("01:02:0", watch.GetLogData(StopwatchData.StartTime))
+                ' A day or more logs the 23:59:59 the label stops at, not the wrapped hours.
+                TerminalClock.Today = TerminalClock.Today.AddDays(1)
+                Assert.Equal("23:59:59", watch.GetLogData(StopwatchData.DifferentialTime))
                 watch.Clear()
             Finally
+                TerminalClock.Today = DateTime.Now
                 TerminalClock.TimeOfDay = DateTime.Now
             End Try
         End Using
