@@ -667,11 +667,11 @@ Public Class BtMasterCheckControl
             PathUtility.Combine("\FlashDisk\BT_FILES\drv1\", _btDataFormatControl.DataBaseName)
 
         Using dt As DataTable = DbAccess.ExecuteQueryTypeSql(dataBaseFilePath, execSql, resultFieldTypes)
-            Dim Error_Renamed As String = ErrorManager.GetError()
+            Dim errorMessage As String = ErrorManager.GetError()
             ' A query error is shown and treated as no data, which makes ConfirmRestart skip
             ' clearing.
-            If Error_Renamed <> Nothing Then
-                MessageUtility.ShowMessage(Error_Renamed)
+            If errorMessage <> Nothing Then
+                MessageUtility.ShowMessage(errorMessage)
                 Return False
             End If
 
@@ -762,9 +762,9 @@ Public Class BtMasterCheckControl
             PathUtility.Combine("\FlashDisk\BT_FILES\drv1\", _btDataFormatControl.DataBaseName)
 
         Using dt As DataTable = DbAccess.ExecuteQueryTypeSql(dataBaseFilePath, execSql, resultFieldTypes)
-            Dim Error_Renamed As String = ErrorManager.GetError()
-            If Error_Renamed <> Nothing Then
-                MessageUtility.ShowMessage(Error_Renamed)
+            Dim errorMessage As String = ErrorManager.GetError()
+            If errorMessage <> Nothing Then
+                MessageUtility.ShowMessage(errorMessage)
                 Return False
             End If
 
@@ -992,9 +992,9 @@ Public Class BtMasterCheckControl
             PathUtility.Combine("\FlashDisk\BT_FILES\drv1\", _btDataFormatControl.DataBaseName)
 
         Using dt As DataTable = DbAccess.ExecuteQueryTypeSql(dataBaseFilePath, execSql, resultFieldTypes)
-            Dim Error_Renamed As String = ErrorManager.GetError()
-            If Error_Renamed <> Nothing Then
-                MessageUtility.ShowMessage(Error_Renamed)
+            Dim errorMessage As String = ErrorManager.GetError()
+            If errorMessage <> Nothing Then
+                MessageUtility.ShowMessage(errorMessage)
                 Return False
             End If
 
@@ -1254,9 +1254,9 @@ Public Class BtMasterCheckControl
 
         DbAccess.ExecuteUpdateTypeSql(dataBaseFilePath, execSql, False)
 
-        Dim Error_Renamed As String = ErrorManager.GetError()
-        If Error_Renamed <> Nothing Then
-            MessageUtility.ShowMessage(Error_Renamed)
+        Dim errorMessage As String = ErrorManager.GetError()
+        If errorMessage <> Nothing Then
+            MessageUtility.ShowMessage(errorMessage)
             Return
         End If
         ' Reloads with an empty voucher. With a voucher input this returns False and leaves the
@@ -1290,9 +1290,9 @@ Public Class BtMasterCheckControl
            PathUtility.Combine("\FlashDisk\BT_FILES\drv1\", _btDataFormatControl.DataBaseName)
 
         Using vouchers As DataTable = DbAccess.ExecuteQueryTypeSql(dataBaseFilePath, s, resultFieldTypes)
-            Dim Error_Renamed As String = ErrorManager.GetError()
-            If Error_Renamed <> Nothing Then
-                MessageUtility.ShowMessage(Error_Renamed)
+            Dim errorMessage As String = ErrorManager.GetError()
+            If errorMessage <> Nothing Then
+                MessageUtility.ShowMessage(errorMessage)
                 Return
             End If
 
@@ -1309,10 +1309,10 @@ Public Class BtMasterCheckControl
 
                 DbAccess.ExecuteUpdateTypeSql(dataBaseFilePath, execSql, False)
 
-                Error_Renamed = ErrorManager.GetError()
+                errorMessage = ErrorManager.GetError()
                 ' Stops at the first failed delete. Vouchers handled before it stay deleted.
-                If Error_Renamed <> Nothing Then
-                    MessageUtility.ShowMessage(Error_Renamed)
+                If errorMessage <> Nothing Then
+                    MessageUtility.ShowMessage(errorMessage)
                     Return
                 End If
             Next i
@@ -1339,9 +1339,9 @@ Public Class BtMasterCheckControl
 
         DbAccess.ExecuteUpdateTypeSql(dataBaseFilePath, execSql, False)
 
-        Dim Error_Renamed As String = ErrorManager.GetError()
-        If Error_Renamed <> Nothing Then
-            MessageUtility.ShowMessage(Error_Renamed)
+        Dim errorMessage As String = ErrorManager.GetError()
+        If errorMessage <> Nothing Then
+            MessageUtility.ShowMessage(errorMessage)
             Return
         End If
         UpdateCurrentVoucherInfo(String.Empty)
@@ -1433,9 +1433,9 @@ Public Class BtMasterCheckControl
             PathUtility.Combine("\FlashDisk\BT_FILES\drv1\", _btDataFormatControl.DataBaseName)
 
         Using dt As DataTable = DbAccess.ExecuteQueryTypeSql(dataBaseFilePath, execSql, paramFieldTypes)
-            Dim Error_Renamed As String = ErrorManager.GetError()
-            If Error_Renamed <> Nothing Then
-                MessageUtility.ShowMessage(Error_Renamed)
+            Dim errorMessage As String = ErrorManager.GetError()
+            If errorMessage <> Nothing Then
+                MessageUtility.ShowMessage(errorMessage)
                 Return
             End If
 
@@ -1472,10 +1472,10 @@ Public Class BtMasterCheckControl
 
                 DbAccess.ExecuteUpdateTypeSql(dataBaseFilePath, s, False)
 
-                Error_Renamed = ErrorManager.GetError()
+                errorMessage = ErrorManager.GetError()
                 ' Stops at the first failed update. Items updated before it keep their new counts.
-                If Error_Renamed <> Nothing Then
-                    MessageUtility.ShowMessage(Error_Renamed)
+                If errorMessage <> Nothing Then
+                    MessageUtility.ShowMessage(errorMessage)
                     Return
                 End If
             Next
@@ -1523,9 +1523,9 @@ Public Class BtMasterCheckControl
 
         ' GetInputQuantity returns Integer.MinValue on a parse failure. This check stops before
         ' that value can reach the update.
-        Dim Error_Renamed As String = ErrorManager.GetError()
-        If Error_Renamed <> Nothing Then
-            MessageUtility.ShowMessage(Error_Renamed)
+        Dim errorMessage As String = ErrorManager.GetError()
+        If errorMessage <> Nothing Then
+            MessageUtility.ShowMessage(errorMessage)
             Return
         End If
 
@@ -1539,9 +1539,9 @@ Public Class BtMasterCheckControl
         ' current text of the input boxes.
         DbAccess.ExecuteUpdateTypeSql(dataBaseFilePath, execSql, False)
 
-        Error_Renamed = ErrorManager.GetError()
-        If Error_Renamed <> Nothing Then
-            MessageUtility.ShowMessage(Error_Renamed)
+        errorMessage = ErrorManager.GetError()
+        If errorMessage <> Nothing Then
+            MessageUtility.ShowMessage(errorMessage)
             Return
         End If
 
@@ -1567,9 +1567,9 @@ Public Class BtMasterCheckControl
 
         DbAccess.ExecuteUpdateTypeSql(dataBaseFilePath, saveDataSql, False)
 
-        Dim Error_Renamed As String = ErrorManager.GetError()
-        If Error_Renamed <> Nothing Then
-            MessageUtility.ShowMessage(Error_Renamed)
+        Dim errorMessage As String = ErrorManager.GetError()
+        If errorMessage <> Nothing Then
+            MessageUtility.ShowMessage(errorMessage)
             Return
         End If
 
@@ -1577,9 +1577,9 @@ Public Class BtMasterCheckControl
 
         DbAccess.ExecuteUpdateTypeSql(dataBaseFilePath, deleteDataSql, False)
 
-        Error_Renamed = ErrorManager.GetError()
-        If Error_Renamed <> Nothing Then
-            MessageUtility.ShowMessage(Error_Renamed)
+        errorMessage = ErrorManager.GetError()
+        If errorMessage <> Nothing Then
+            MessageUtility.ShowMessage(errorMessage)
             Return
         End If
 
@@ -1589,9 +1589,9 @@ Public Class BtMasterCheckControl
 
         DbAccess.ExecuteUpdateTypeSql(dataBaseFilePath, clearSentNumSql, False)
 
-        Error_Renamed = ErrorManager.GetError()
-        If Error_Renamed <> Nothing Then
-            MessageUtility.ShowMessage(Error_Renamed)
+        errorMessage = ErrorManager.GetError()
+        If errorMessage <> Nothing Then
+            MessageUtility.ShowMessage(errorMessage)
             Return
         End If
 
@@ -2154,9 +2154,9 @@ Public Class BtMasterCheckControl
             PathUtility.Combine("\FlashDisk\BT_FILES\drv1\", _btDataFormatControl.DataBaseName)
 
         Using dt As DataTable = DbAccess.ExecuteQueryTypeSql(dataBaseFilePath, execSql, remainingOfItemsFieldTypes)
-            Dim Error_Renamed As String = ErrorManager.GetError()
-            If Error_Renamed <> Nothing Then
-                MessageUtility.ShowMessage(Error_Renamed)
+            Dim errorMessage As String = ErrorManager.GetError()
+            If errorMessage <> Nothing Then
+                MessageUtility.ShowMessage(errorMessage)
                 Return False
             End If
 
@@ -2507,8 +2507,8 @@ Public Class BtMasterCheckControl
     Private Function CheckInputQuantity() As Boolean
         Dim quantity As Integer = GetInputQuantity()
 
-        Dim Error_Renamed As String = ErrorManager.GetError()
-        If Error_Renamed <> Nothing Then
+        Dim errorMessage As String = ErrorManager.GetError()
+        If errorMessage <> Nothing Then
             Return False
         End If
 
@@ -2537,12 +2537,12 @@ Public Class BtMasterCheckControl
 
             If Not IsNothing(quantityStr) Then
                 Dim quantity As Integer = MathUtility.ParseToInteger(quantityStr)
-                Dim Error_Renamed As String = ErrorManager.GetError()
+                Dim errorMessage As String = ErrorManager.GetError()
 
-                If Error_Renamed <> Nothing Then
+                If errorMessage <> Nothing Then
                     ' The error is set again so that callers which read ErrorManager after this
                     ' call still see the failure.
-                    ErrorManager.SetError(Error_Renamed)
+                    ErrorManager.SetError(errorMessage)
                     Return Integer.MinValue
                 End If
 
@@ -2667,13 +2667,13 @@ Public Class BtMasterCheckControl
                 New List(Of String)(New String() {newCurrentVoucher}), _
                 _userMasterDataInfo, dataBaseFilePath, False)
 
-        Dim Error_Renamed As String = ErrorManager.GetError()
+        Dim errorMessage As String = ErrorManager.GetError()
         ' A communication error raises CommunicationErrorOccurred but still returns True, so input
         ' continues with the local master data. Any other error shows a message and stops.
         If ErrorManager.GetCommunicationError() Then
             RaiseEvent CommunicationErrorOccurred(Me, EventArgs.Empty)
-        ElseIf Error_Renamed <> Nothing Then
-            MessageUtility.ShowMessage(Error_Renamed)
+        ElseIf errorMessage <> Nothing Then
+            MessageUtility.ShowMessage(errorMessage)
             Return False
         End If
 
