@@ -2,7 +2,7 @@ Imports System.IO
 Imports JobExample
 
 ''' <summary>
-''' Checking jobs (PLAN L7-L9): collation, conditions, master check with its item list and receive
+''' Checking jobs: collation, conditions, master check with its item list and receive
 ''' list, search view.
 ''' </summary>
 Public Class CheckingTests

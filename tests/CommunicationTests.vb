@@ -3,7 +3,7 @@ Imports System.Text
 Imports JobExample
 
 ''' <summary>
-''' Communication jobs (PLAN L10-L12) through the example against the stand-ins, then the rules they
+''' Communication jobs through the example against the stand-ins, then the rules they
 ''' rest on: the real-time request contract (record quoting, batches, results in batches), the WLAN
 ''' status, retries, and the LR1 record layout. Each test points the stand-ins at fresh folders.
 ''' </summary>

@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' DbAccess (PLAN L13) through its public jobs on temporary database files in drive 1, and the
+''' DbAccess through its public jobs on temporary database files in drive 1, and the
 ''' shared parameters kept in SharedParameter.dat.
 ''' </summary>
 Public Class DbAccessTests

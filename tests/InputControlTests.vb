@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 Imports JobExample
 
 ''' <summary>
-''' Input controls (PLAN L1-L2) as the example's InputScreen joins them: text boxes with their
+''' Input controls as the example's InputScreen joins them: text boxes with their
 ''' checks, the scanner profile they push, several codes read together, GS1 AI extraction, and the
 ''' date box by keypad, arrow keys and scan; then the rules they rest on.
 ''' </summary>

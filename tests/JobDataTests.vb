@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text
 
 ''' <summary>
-''' Job data (PLAN L6): records written by BtDataFormatControl, counted, refused, exported as CSV,
+''' Job data: records written by BtDataFormatControl, counted, refused, exported as CSV,
 ''' and the formatting rules of OutputDataUtility and the log items.
 ''' </summary>
 Public Class JobDataTests

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Reflection
 
 ''' <summary>
-''' The program's own jobs (PLAN P1-P6) from its top menu: settings, date and time, the Start
+''' The program's own jobs from its top menu: settings, date and time, the Start
 ''' button, exit and the password lock; then the rules they rest on.
 ''' </summary>
 Public Class ProgramJobTests

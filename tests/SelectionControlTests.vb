@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports JobExample
 
 ''' <summary>
-''' Selection controls (PLAN L3-L5) as the example's SelectionScreen and DisplayScreen join them:
+''' Selection controls as the example's SelectionScreen and DisplayScreen join them:
 ''' drop-down and lookup over htdat masters, radio buttons, count-up, focus transition, stopwatch,
 ''' picture, labels and a shared parameter; and the rules they rest on.
 ''' </summary>

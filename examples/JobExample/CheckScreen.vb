@@ -1,5 +1,5 @@
 ''' <summary>
-''' Collation and conditions (PLAN L7): the entered code is collated with the reference code up to
+''' Collation and conditions: the entered code is collated with the reference code up to
 ''' three times (1:N), each result written as OK/NG to __data_Check.dat; F1 (all) and F2 (any)
 ''' judge the conditions: reference equals entry, checked, due date not past, before 18:00.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' File transfer with the host PC (PLAN L10): F1 sends JobDataScreen's data file and backs it up
+''' File transfer with the host PC: F1 sends JobDataScreen's data file and backs it up
 ''' once sent, F2 receives the master files the other screens read into drive 1. A failed transfer
 ''' shows the communication error dialog. The host is the folder BT_HOST_DIR (see README).
 ''' </summary>

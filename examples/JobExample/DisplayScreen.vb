@@ -1,5 +1,5 @@
 ''' <summary>
-''' Display job (PLAN L4): the worker entered on the selection screen (shared parameter), the
+''' Display job: the worker entered on the selection screen (shared parameter), the
 ''' terminal's date, time, id and name, a stopwatch with its Start/Clear buttons, and a picture
 ''' from drive 1 (sample.png).
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Input job (PLAN L1-L2): quantity (numeric, 1 to 500, repeated digits asked), lot (at most 10
+''' Input job: quantity (numeric, 1 to 500, repeated digits asked), lot (at most 10
 ''' bytes, not empty), shelf (pattern A[0-9][0-9]), a GS1-128 label read as two codes at once
 ''' (ordered by full detection: 01 first, then 10) whose lot (AI 10) is shown, and a date by keypad
 ''' or scan. Each box hands on to the next; every input is shown on the status line.

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The master check's item list (PLAN L8): the current voucher's items with their ordered and
+''' The master check's item list: the current voucher's items with their ordered and
 ''' remaining counts, and the progress over items and vouchers.
 ''' </summary>
 Public Class ItemListScreen

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job data (PLAN L6): code and quantity go to __data_JobData.dat with the terminal's date and
+''' Job data: code and quantity go to __data_JobData.dat with the terminal's date and
 ''' time; the count label and the log table follow each record (the table filtered by the code's
 ''' start); 出力 writes the records as CSV to the SD card drive. JobHistoryScreen pages through them.
 ''' </summary>

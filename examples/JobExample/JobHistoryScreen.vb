@@ -1,5 +1,5 @@
 ''' <summary>
-''' History of the job data (PLAN L6): one record of __data_JobData.dat at a time, newest first.
+''' History of the job data: one record of __data_JobData.dat at a time, newest first.
 ''' F2/F3 or Left/Right page, Enter on a field edits it, F4 deletes one or all records.
 ''' Registered after JobDataScreen, whose record format it shows.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Bluetooth output unit (PLAN L12): 検索 lists the units in reach, a row fills the address, 接続
+''' Bluetooth output unit: 検索 lists the units in reach, a row fills the address, 接続
 ''' connects (asking to save a changed address in BtLr1BdAddress.dat), 切断 disconnects. A text
 ''' entered in 出力 is sent to the saved unit as one record: size, "LR1" and the text, comma
 ''' separated, framed by STX and ETX. The units are BT_LR1_UNITS (see README).

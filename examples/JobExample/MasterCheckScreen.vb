@@ -1,5 +1,5 @@
 ''' <summary>
-''' Master check job (PLAN L8): a voucher and its item codes checked against drive 1's master
+''' Master check job: a voucher and its item codes checked against drive 1's master
 ''' check.pkdat (see README), each checked quantity written to __data_MasterCheck.dat.
 ''' F1 resets the current voucher's data, F2 asks the restart question.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Master check in real-time mode (PLAN L11): a voucher's items are fetched from the host table
+''' Master check in real-time mode: a voucher's items are fetched from the host table
 ''' pkmaster (voucher, item, order count, processed count) when the voucher is entered, then
 ''' checked item by item; each checked quantity goes to the host table rtcheck and is counted as
 ''' sent, or stays in __data_RealTimeCheck.dat when the host is out of reach and goes with the next

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The host's records of RealTimeScreen (PLAN L11): one record of the host table rtdata at a time,
+''' The host's records of RealTimeScreen: one record of the host table rtdata at a time,
 ''' newest first; F2/F3 page. With records still kept on the terminal it first asks which to show.
 ''' A communication error shows the error dialog. Registered after RealTimeScreen.
 ''' </summary>

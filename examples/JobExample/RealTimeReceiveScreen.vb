@@ -1,5 +1,5 @@
 ''' <summary>
-''' The real-time master check's receive list (PLAN L11): voucher numbers entered here are fetched
+''' The real-time master check's receive list: voucher numbers entered here are fetched
 ''' from the host table pkmaster in one request by F1 (an empty list fetches every voucher). A
 ''' communication error shows the error dialog. Registered after RealTimeCheckScreen.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Real-time host (PLAN L11): an item code is looked up in the host's items.db table htdat (name,
+''' Real-time host: an item code is looked up in the host's items.db table htdat (name,
 ''' price); code and quantity then go straight to the host table rtdata, or stay in
 ''' __data_RealTime.dat when the host is out of reach and go with the next record. F1 opens the
 ''' WLAN. A communication error shows the error dialog. The host is BT_RQ_DB (see README).

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The master check's receive list (PLAN L8): voucher numbers to receive, up to 30; the clear
+''' The master check's receive list: voucher numbers to receive, up to 30; the clear
 ''' button empties the list.
 ''' </summary>
 Public Class ReceiveListScreen

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Search view (PLAN L9): an item code looked up in drive 1's items.db table htdat (see README)
+''' Search view: an item code looked up in drive 1's items.db table htdat (see README)
 ''' shows the item's name and price; a scanned code is split into its parts by range and by AI.
 ''' </summary>
 Public Class SearchScreen

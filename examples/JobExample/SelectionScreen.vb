@@ -1,5 +1,5 @@
 ''' <summary>
-''' Selection job (PLAN L3-L5): worker (shared parameter), place from a drop-down over
+''' Selection job: worker (shared parameter), place from a drop-down over
 ''' PlaceMaster.dat, kind by radio buttons, item code looked up in ItemMaster.dat and counted up,
 ''' quantity. Each record goes to __data_SelectionJob.dat; after the quantity, focus goes back to
 ''' the item and the item and quantity are reset.
