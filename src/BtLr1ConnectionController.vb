@@ -452,7 +452,7 @@ Public Class BtLr1ConnectionController
 
         ' The input is read as pairs of hex digits. For example, "0D0A" gives the two bytes 0x0D
         ' and 0x0A.
-        Dim string16() As String = New [String](CType(hexString.Length \ 2, Integer) - 1) {}
+        Dim string16() As String = New [String](hexString.Length \ 2 - 1) {}
 
         For i As Integer = 0 To string16.Length - 1
             string16(i) = CStr(hexString.Chars(i * 2)) & hexString.Chars(i * 2 + 1)
