@@ -716,11 +716,11 @@ Public Class BtMasterCheckControl
 
         ' 作業No.を結合してデータ件数を取得する
         If existsVoucher Then
-            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
 
             If Not String.IsNullOrEmpty(voucher) Then
-                sb.Append(" AND MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+                sb.Append(" AND MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
                 sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
             End If
         End If
@@ -807,7 +807,7 @@ Public Class BtMasterCheckControl
         ' True when some voucher with an incomplete item also has at least one matching log row.
         ' Vouchers with no scans at all do not count.
         Dim resultFieldTypes As New List(Of FieldTypePair)
-        resultFieldTypes.Add(masterFieldName(0))
+        resultFieldTypes.Add(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER))
 
         Dim s As String = CreateSelectIncompleteVouchersSql()
         If String.IsNullOrEmpty(s) Then
@@ -818,10 +818,10 @@ Public Class BtMasterCheckControl
             PathUtility.Combine("\FlashDisk\BT_FILES\drv1\", _btDataFormatControl.DataBaseName)
 
         Using vouchers As DataTable = DbAccess.ExecuteQueryTypeSql(dataBaseFilePath, s, resultFieldTypes)
-            Dim e As String = ErrorManager.GetError()
+            Dim errorMessage As String = ErrorManager.GetError()
 
-            If e <> Nothing Then
-                MessageUtility.ShowMessage(e)
+            If errorMessage <> Nothing Then
+                MessageUtility.ShowMessage(errorMessage)
                 Return False
             End If
 
@@ -857,7 +857,7 @@ Public Class BtMasterCheckControl
         ' DISTINCT returns each incomplete voucher once, including vouchers whose items have no
         ' log rows yet, because of the left join.
         sb.Append("SELECT DISTINCT")
-        sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+        sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
         ' 取得条件と繋がるSQLを次に作成
         sb.Append(conditionSql)
 
@@ -949,7 +949,7 @@ Public Class BtMasterCheckControl
 
             ' 作業No.が存在するか否か
             If existsVoucher Then
-                sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+                sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
                 sb.Append(" = LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
             End If
 
@@ -968,9 +968,9 @@ Public Class BtMasterCheckControl
 
         ' A master row is incomplete when field 5 - field 6 - field 7 - the logged total is above
         ' zero. The halfway-item and delete queries use the same test.
-        sb.Append(" WHERE 0 < (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(5).Field))
-        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(6).Field))
-        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(7).Field))
+        sb.Append(" WHERE 0 < (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.ORDERCOUNT_COLUMN_NUMBER).Field))
+        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.PROCESSEDCOUNT_COLUMN_NUMBER).Field))
+        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field))
         sb.Append("-IFNULL(LOGTABLE.Quantity, 0)")
         sb.Append(")")
 
@@ -1082,7 +1082,7 @@ Public Class BtMasterCheckControl
 
         ' 作業No.が存在するか否か
         If existsVoucher Then
-            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
         End If
 
@@ -1097,9 +1097,9 @@ Public Class BtMasterCheckControl
             sb.Append(" = LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.ItemKeysFieldName(k)))
         Next
 
-        sb.Append(" AND 0 < (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(5).Field))
-        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(6).Field))
-        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(7).Field))
+        sb.Append(" AND 0 < (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.ORDERCOUNT_COLUMN_NUMBER).Field))
+        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.PROCESSEDCOUNT_COLUMN_NUMBER).Field))
+        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field))
         sb.Append("-IFNULL(LOGTABLE.Quantity, 0)")
         sb.Append(")")
 
@@ -1190,7 +1190,7 @@ Public Class BtMasterCheckControl
 
         ' 作業No.が存在するか否か
         If existsVoucher Then
-            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = SUMDATA." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
         End If
 
@@ -1207,9 +1207,9 @@ Public Class BtMasterCheckControl
         Next
 
         ' Same remaining test as the condition builders, applied to the per-key sums in SUMDATA.
-        sb.Append(" AND 0 < (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(5).Field))
-        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(6).Field))
-        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(7).Field))
+        sb.Append(" AND 0 < (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.ORDERCOUNT_COLUMN_NUMBER).Field))
+        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.PROCESSEDCOUNT_COLUMN_NUMBER).Field))
+        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field))
         sb.Append("-IFNULL(SUMDATA.Quantity, 0)")
         sb.Append(")) AS TARGET")
         sb.Append(" WHERE")
@@ -1273,7 +1273,7 @@ Public Class BtMasterCheckControl
             BtMasterCheckUtility.GetMasterFileFieldsInformation()
 
         Dim resultFieldTypes As New List(Of FieldTypePair)
-        resultFieldTypes.Add(New FieldTypePair(masterFieldName(0).Field, "text"))
+        resultFieldTypes.Add(New FieldTypePair(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field, "text"))
 
         Dim s As String = CreateSelectIncompleteVouchersSql()
         ' The SQL is built before OpenDatabase is called, and its builder checks for the log table
@@ -1409,7 +1409,7 @@ Public Class BtMasterCheckControl
             BtMasterCheckUtility.GetMasterFileFieldsInformation()
 
         If existsVoucher Then
-            paramFieldTypes.Add(New FieldTypePair(masterFieldName(0).Field, "text"))
+            paramFieldTypes.Add(New FieldTypePair(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field, "text"))
         End If
 
         Dim i As Integer
@@ -1496,16 +1496,16 @@ Public Class BtMasterCheckControl
 
         ' 作業No.入力項目が存在するか否か
         Dim existsVoucher As Boolean = Not IsNothing(_inputVoucher)
-        Dim mfi() As FieldTypePair = BtMasterCheckUtility.GetMasterFileFieldsInformation()
+        Dim masterFieldName() As FieldTypePair = BtMasterCheckUtility.GetMasterFileFieldsInformation()
 
         If existsVoucher Then
             ' 作業No.を入力している場合、WHERE句に作業No.の条件を入れる必要がある
-            paramFieldTypes.Add(New FieldTypePair(mfi(0).Field, "text"))
+            paramFieldTypes.Add(New FieldTypePair(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field, "text"))
         End If
 
         For i As Integer = 0 To _itemKeysCount - 1
             ' WHERE句にアイテムNo.の条件
-            paramFieldTypes.Add(New FieldTypePair(mfi(BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER(i)).Field, "text"))
+            paramFieldTypes.Add(New FieldTypePair(masterFieldName(BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER(i)).Field, "text"))
         Next
 
         ' マスタとログデータを結合して、一致する行を取得するSQL文
@@ -1645,9 +1645,9 @@ Public Class BtMasterCheckControl
 
         ' REMAINING = field 5 - field 6 - field 7 - the summed logged quantity for that item.
         ' Example: 10 - 2 - 3 - (1 + 3) = 1, so the item still counts as incomplete.
-        sb.Append(", (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(5).Field))
-        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(6).Field))
-        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(7).Field))
+        sb.Append(", (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.ORDERCOUNT_COLUMN_NUMBER).Field))
+        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.PROCESSEDCOUNT_COLUMN_NUMBER).Field))
+        sb.Append("-MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field))
 
         ' Without a log table, no sum is subtracted and no join is added, so the field name info
         ' (Nothing in that case) is never read.
@@ -1664,7 +1664,7 @@ Public Class BtMasterCheckControl
             sb.Append(" ON")
 
             If existsVoucher Then
-                sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+                sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
                 sb.Append(" = LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
             End If
 
@@ -1683,7 +1683,7 @@ Public Class BtMasterCheckControl
 
         ' 作業No.が空ではない場合のみWhere文を作成
         If Not String.IsNullOrEmpty(voucher) Then
-            sb.Append(" WHERE MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(" WHERE MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
 
@@ -1695,7 +1695,7 @@ Public Class BtMasterCheckControl
 
         ' 作業No.が存在するか否か
         If existsVoucher Then
-            sb.Append("MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append("MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             isFirst = False
         End If
 
@@ -1745,10 +1745,10 @@ Public Class BtMasterCheckControl
         sb.Append("UPDATE SUBDB." & DbAccess.EncloseDoubleQuotations("pkdat"))
         ' New value = current field 7 + the sum of matching log quantities. Example: shipped 3
         ' with log rows of 2 and 4 gives 9.
-        sb.Append(" SET " & DbAccess.EncloseDoubleQuotations(masterFieldName(7).Field) & "= ")
+        sb.Append(" SET " & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field) & "= ")
         sb.Append(" (")
         sb.Append("SELECT")
-        sb.Append(" (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(7).Field))
+        sb.Append(" (MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field))
         sb.Append(" +SUM(IFNULL(LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.QuantityFieldName) & ",0))) AS NEWSENTNUM")
         sb.Append(" FROM SUBDB." & DbAccess.EncloseDoubleQuotations("pkdat") & " AS MASTERTABLE")
         sb.Append(" , " & DbAccess.EncloseDoubleQuotations(_btDataFormatControl.TableName) & " AS LOGTABLE")
@@ -1758,9 +1758,9 @@ Public Class BtMasterCheckControl
         If existsVoucher Then
             ' The subquery and the outer WHERE pin the same voucher and keys, so the subquery
             ' yields a single value for the row being updated.
-            sb.Append("MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append("MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
-            sb.Append(" AND MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(" AND MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
         End If
 
@@ -1791,7 +1791,7 @@ Public Class BtMasterCheckControl
 
         ' 作業No.が存在するか否か
         If existsVoucher Then
-            sb.Append("MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append("MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             isFirst = False
         End If
 
@@ -1813,7 +1813,7 @@ Public Class BtMasterCheckControl
 
         ' 作業No.を入力している場合、作業No.の条件が存在する
         If existsVoucher Then
-            sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
 
@@ -1856,14 +1856,14 @@ Public Class BtMasterCheckControl
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("UPDATE SUBDB." & DbAccess.EncloseDoubleQuotations("pkdat"))
-        sb.Append(" SET " & DbAccess.EncloseDoubleQuotations(masterFieldName(7).Field) & "= ")
+        sb.Append(" SET " & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field) & "= ")
         ' The quantity is added as given, with no check against the remaining count.
-        sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName(7).Field) & "+" & quantity.ToString())
+        sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field) & "+" & quantity.ToString())
         sb.Append(" WHERE ")
 
         ' 作業No.を入力している場合、作業No.の条件が存在する
         If existsVoucher Then
-            sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
 
@@ -1908,7 +1908,7 @@ Public Class BtMasterCheckControl
         sb.Append("SELECT DISTINCT")
 
         If existsVoucher Then
-            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
         End If
 
         Dim i As Integer
@@ -1928,7 +1928,7 @@ Public Class BtMasterCheckControl
 
         ' 作業No.を結合して更新データを取得する
         If existsVoucher Then
-            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(" MASTERTABLE." & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = LOGTABLE." & DbAccess.EncloseDoubleQuotations(_dataTableFieldNameInfo.VoucherFieldName))
         End If
 
@@ -2279,11 +2279,11 @@ Public Class BtMasterCheckControl
         Dim sb As New System.Text.StringBuilder
 
         sb.Append("UPDATE SUBDB." & DbAccess.EncloseDoubleQuotations("pkdat"))
-        sb.Append(" SET " & DbAccess.EncloseDoubleQuotations(masterFieldName(7).Field) & "= 0")
+        sb.Append(" SET " & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field) & "= 0")
 
         ' 作業No.が空ではない場合、Where文を作成する
         If Not String.IsNullOrEmpty(voucher) Then
-            sb.Append(" WHERE " & DbAccess.EncloseDoubleQuotations(masterFieldName(0).Field))
+            sb.Append(" WHERE " & DbAccess.EncloseDoubleQuotations(masterFieldName(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field))
             sb.Append(" = " & DbAccess.FormatSqlValue("text", voucher))
         End If
 

@@ -586,7 +586,7 @@ Public Class BtMasterCheckItemListView
     ) As String
         ' Index 0 is the same field CreateSelectRemainingOfItemsSql selects as the voucher column,
         ' so SUBQUERY exposes it under this name.
-        Dim voucherNoField As String = BtMasterCheckUtility.GetMasterFileFieldsInformation()(0).Field
+        Dim voucherNoField As String = BtMasterCheckUtility.GetMasterFileFieldsInformation()(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field
 
         Dim stb As New System.Text.StringBuilder()
 
@@ -641,8 +641,8 @@ Public Class BtMasterCheckItemListView
         Dim incompleteQuantityField As String
 
         '' ログテーブル側の列名
-        Dim voucherNoTable As String
-        Dim quantityTable As String
+        Dim logVoucherNoField As String
+        Dim logQuantityField As String
 
         '' マスタとログテーブル分離用
         Const ItemsMasterTable As String = "MASTERTABLE"
@@ -651,33 +651,33 @@ Public Class BtMasterCheckItemListView
         Dim fieldsInfo() As FieldTypePair = BtMasterCheckUtility.GetMasterFileFieldsInformation()
 
         '' マスタ側の列名
-        voucherNoField = fieldsInfo(0).Field
+        voucherNoField = fieldsInfo(BtMasterCheckUtility.VOUCHER_COLUMN_NUMBER).Field
         ReDim itemsField(BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER.Length - 1)
         For i As Integer = 0 To BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER.Length - 1
             itemsField(i) = fieldsInfo(BtMasterCheckUtility.ITEMKEYS_COLUMN_NUMBER(i)).Field
         Next
-        receivingQuantityField = fieldsInfo(5).Field
-        reservationQuantityField = fieldsInfo(6).Field
-        incompleteQuantityField = fieldsInfo(7).Field
+        receivingQuantityField = fieldsInfo(BtMasterCheckUtility.ORDERCOUNT_COLUMN_NUMBER).Field
+        reservationQuantityField = fieldsInfo(BtMasterCheckUtility.PROCESSEDCOUNT_COLUMN_NUMBER).Field
+        incompleteQuantityField = fieldsInfo(BtMasterCheckUtility.SENTCOUNT_COLUMN_NUMBER).Field
 
         '' ログテーブル側の商品キー列名
-        Dim itemsKeyFieldExecute() As String
+        Dim logItemKeyFields() As String
 
-        voucherNoTable = String.Empty
-        ReDim itemsKeyFieldExecute(_itemKeysCount)
-        ' The voucher log column is resolved only when vouchers are used. Otherwise voucherNoTable
+        logVoucherNoField = String.Empty
+        ReDim logItemKeyFields(_itemKeysCount)
+        ' The voucher log column is resolved only when vouchers are used. Otherwise logVoucherNoField
         ' stays empty and the join never references it.
         If _useVoucher Then
             '' 伝票番号の設定
-            voucherNoTable = _btDataFormatControl.GetLogItem(_logVoucherColumnNumber).TableItemName
+            logVoucherNoField = _btDataFormatControl.GetLogItem(_logVoucherColumnNumber).TableItemName
         End If
 
         '' 読み込む商品項目列の取得
         For i As Integer = 0 To _itemKeysCount - 1
-            itemsKeyFieldExecute(i) = _btDataFormatControl.GetLogItem(_logItemKeysColumnNumbers(i)).TableItemName
+            logItemKeyFields(i) = _btDataFormatControl.GetLogItem(_logItemKeysColumnNumbers(i)).TableItemName
         Next
         '' 読み込む数量列の取得
-        quantityTable = _btDataFormatControl.GetLogItem(_logQuantityColumnNumber).TableItemName
+        logQuantityField = _btDataFormatControl.GetLogItem(_logQuantityColumnNumber).TableItemName
 
         '' ログテーブルがあるかどうか
         HasTableInSql = DbAccess.HasTable(_btDataFormatControl.PathWindowsLogDataBase, _btDataFormatControl.TableName)
@@ -714,7 +714,7 @@ Public Class BtMasterCheckItemListView
         ' becomes 0.
         If HasTableInSql Then
             '' ログテーブルがある場合はログの数量も差し引く
-            selectSql.Append("-" & "SUM(IFNULL(" & ItemsLogTable & "." & DbAccess.EncloseDoubleQuotations(quantityTable) & ",0))")
+            selectSql.Append("-" & "SUM(IFNULL(" & ItemsLogTable & "." & DbAccess.EncloseDoubleQuotations(logQuantityField) & ",0))")
         End If
         '' エイリアスにしなければ実残数がとれない
         selectSql.Append(") AS REMAINING")
@@ -735,7 +735,7 @@ Public Class BtMasterCheckItemListView
             Dim isFirstOnCondition As Boolean = True
             If _useVoucher Then
                 selectSql.Append(" ON " & ItemsMasterTable & "." & DbAccess.EncloseDoubleQuotations(voucherNoField))
-                selectSql.Append(" = " & ItemsLogTable & "." & DbAccess.EncloseDoubleQuotations(voucherNoTable))
+                selectSql.Append(" = " & ItemsLogTable & "." & DbAccess.EncloseDoubleQuotations(logVoucherNoField))
                 '' 初回分を消化
                 isFirstOnCondition = False
             End If
@@ -749,7 +749,7 @@ Public Class BtMasterCheckItemListView
                     selectSql.Append(" AND")
                 End If
                 selectSql.Append(" " & ItemsMasterTable & "." & DbAccess.EncloseDoubleQuotations(itemsField(i)))
-                selectSql.Append(" = " & ItemsLogTable & "." & DbAccess.EncloseDoubleQuotations(itemsKeyFieldExecute(i)))
+                selectSql.Append(" = " & ItemsLogTable & "." & DbAccess.EncloseDoubleQuotations(logItemKeyFields(i)))
                 '' 初回分を消化
                 isFirstOnCondition = False
             Next

@@ -2,14 +2,14 @@ Public Class BtMasterCheckUtility
   Private Const FIELD_NAME_PREFIX As String = "field"
 
   ''' <summary>
-  ''' The loops in UpdateMasterFileByRealTime use 0 To 3 directly and assume this is 4.
+  ''' The loops in UpdateMasterFileByRealTime run 0 To MAX_ITEM_KEY_NUM - 1.
   ''' </summary>
   Public Const MAX_ITEM_KEY_NUM As Integer = 4
   ''キー返り値インデックス
   Public Const VOUCHER_COLUMN_NUMBER As Integer = 0
   Public Const VOUCHER_COLUMN_TYPE As String = "text"
   ''' <summary>
-  ''' Must stay in step with MAX_ITEM_KEY_NUM and with the loops written as 0 To 3.
+  ''' Must stay in step with MAX_ITEM_KEY_NUM, which bounds the item-key loops.
   ''' </summary>
   Public Shared ReadOnly ITEMKEYS_COLUMN_NUMBER As Integer() = New Integer() {1, 2, 3, 4}
   Public Const ITEMKEYS_COLUMN_TYPE As String = "text"
@@ -103,7 +103,7 @@ Public Class BtMasterCheckUtility
   ''' <returns></returns>
   ''' <remarks></remarks>
   Public Shared Function GetRealTimeMasterFilePath() As String
-    Return System.IO.Path.Combine(PathUtility.StorageTypeToWindowsPath(App.Enums.StorageDestination.Drive2), REALTIME_USERMASTER_FILENAME)
+    Return System.IO.Path.Combine(PathUtility.StorageTypeToWindowsPath(REALTIME_STRAGE_DESTINATION), REALTIME_USERMASTER_FILENAME)
   End Function
 
   ''' <summary>
@@ -213,8 +213,8 @@ Public Class BtMasterCheckUtility
   ''' <remarks></remarks>
   Public Shared Sub UpdateMasterFileByRealTime(ByVal commErrorDisplayMode As App.Enums.CommunicationErrorDisplayMode, ByVal vouchers As Generic.List(Of String), ByVal userMasterDataInfo As UserMasterDataInformation, ByVal logFilePath As String, ByVal clearExistingList As Boolean)
     Dim voucherIndex = -1
-    Dim itemIndex(3) As Integer
-    For index As Integer = 0 To 3
+    Dim itemIndex(MAX_ITEM_KEY_NUM - 1) As Integer
+    For index As Integer = 0 To MAX_ITEM_KEY_NUM - 1
       itemIndex(index) = -1
     Next index
     Dim orderCountIndex = -1
@@ -228,7 +228,7 @@ Public Class BtMasterCheckUtility
       voucherIndex = selectFieldIndexes.Count - 1
     End If
 
-    For keyCount As Integer = 0 To 3
+    For keyCount As Integer = 0 To MAX_ITEM_KEY_NUM - 1
       If 0 <= userMasterDataInfo.ItemKeysFieldIndex(keyCount) Then
         ''マスタディフェクト内のフィールドインデックスを戻すのではなく、返り値フィールドのインデックスを有効とする
         selectFieldIndexes.Add(userMasterDataInfo.ItemKeysFieldIndex(keyCount))
@@ -297,10 +297,10 @@ Public Class BtMasterCheckUtility
       End If
       ' Checked once after all deletes. On error nothing is inserted, but deletes already done
       ' stay done.
-      Dim itemFieldName As String = ErrorManager.GetError()
-      If Not itemFieldName = Nothing Then
+      Dim errorMessage As String = ErrorManager.GetError()
+      If Not errorMessage = Nothing Then
         ''エラーが発生した。
-        MessageUtility.ShowMessage(itemFieldName)
+        MessageUtility.ShowMessage(errorMessage)
         Return
       End If
       ''REALTIME検索結果を一行ずつ取得し、MasterUtility型に変換
@@ -317,7 +317,7 @@ Public Class BtMasterCheckUtility
         End If
         insertedData(VOUCHER_COLUMN_NUMBER) = New FieldValuePair(FIELD_NAME_PREFIX + (VOUCHER_COLUMN_NUMBER + 1).ToString(Globalization.CultureInfo.InvariantCulture), existingData)
         ''マスターデータキー#1～#4
-        For keyCount As Integer = 0 To 3
+        For keyCount As Integer = 0 To MAX_ITEM_KEY_NUM - 1
           existingData = String.Empty
           If 0 <= itemIndex(keyCount) AndAlso Not IsNothing(masterData.Rows(i)(itemIndex(keyCount))) Then
             existingData = masterData.Rows(i)(itemIndex(keyCount)).ToString()

@@ -101,8 +101,8 @@ Public Class UserMasterDataInformation
 	''' mean "not defined", like the other index fields.
 	''' </summary>
 	Public Sub New()
-		For fieldCount As Integer = 0 To MAX_ITEM_KEY_NUM - 1
-			Me._itemKeysFieldIndex(fieldCount) = -1
+		For index As Integer = 0 To MAX_ITEM_KEY_NUM - 1
+			Me._itemKeysFieldIndex(index) = -1
 		Next
 	End Sub
 
