@@ -438,7 +438,7 @@ Public Class BtInputDateBox
     ''' <summary>
     ''' 照合値総数が初期化された際に発生する
     ''' </summary>
-    Private Event CollationCountUpdated As EventHandler Implements ICollationTarget.CollationCountInitialized
+    Private Event CollationCountInitialized As EventHandler Implements ICollationTarget.CollationCountInitialized
     ''' <summary>日付入力ボックスのコンストラクタ</summary>
     ''' <remarks></remarks>
     Public Sub New()
@@ -496,7 +496,7 @@ Public Class BtInputDateBox
             ' Raised in Finally so listeners are told even when restoring throws.
             RaiseEvent ComparisonValueCountUpdated(Me, EventArgs.Empty)
             ' CollationCountInitializedイベントの代理として発行する
-            RaiseEvent CollationCountUpdated(Me, EventArgs.Empty)
+            RaiseEvent CollationCountInitialized(Me, EventArgs.Empty)
         End Try
     End Sub
     ''' <summary>共有パラメーターを処理に反映する</summary>
@@ -1063,19 +1063,19 @@ Public Class BtInputDateBox
         ' Search results are read first as YYYYMMDD with slashes, then in this box's own format.
         ' If both fail, or the date is out of range, DateTime.MinValue is returned with an error
         ' set.
-        Dim result1 As DateTime = DateUtility.ToDate(resultString, Enums.DatePattern.YYYYMMDD, Enums.DateSeparator.Slash)
+        Dim searchResultDate As DateTime = DateUtility.ToDate(resultString, Enums.DatePattern.YYYYMMDD, Enums.DateSeparator.Slash)
         If ErrorManager.GetError() <> Nothing Then
-            result1 = StringToDate(resultString)
+            searchResultDate = StringToDate(resultString)
             If ErrorManager.GetError() <> Nothing Then
                 ErrorManager.SetError("日付への変換に失敗しました。")
                 Return DateTime.MinValue
             End If
         End If
-        If Not IsInRange(result1) Then
+        If Not IsInRange(searchResultDate) Then
             ErrorManager.SetError("日付への変換に失敗しました。")
             Return DateTime.MinValue
         End If
-        Return result1
+        Return searchResultDate
     End Function
 #End Region
     ''' <summary>文字入力用IMEをセットする</summary>
@@ -1246,7 +1246,7 @@ Public Class BtInputDateBox
                 MyBase.ReadOnly = False
             End If
             ' 入力用キーを半角英数入力用IMEに変更
-            SetKeyCharacter(6UI)
+            SetKeyCharacter(NativeConstants.KEY_CHARACTER_ALPHANUMERIC)
             Bt.SysLib.Device.btSetKeyEnable(UInteger.MaxValue)
             ' The handler is added on every focus gain and removed in LostFocus's Finally, so
             ' scans reach OnScanned while this box holds focus.

@@ -151,7 +151,7 @@ Public Class BtTextBox
     ''' <summary>
     ''' 範囲外エラーを表示するかどうか
     ''' </summary>
-    Private _isShowOutOfRangeErrorError As Boolean = False
+    Private _isShowOutOfRangeError As Boolean = False
 
     ''' <summary>
     ''' 補助照明
@@ -492,10 +492,10 @@ Public Class BtTextBox
 
     Public Property IsShowOutOfRangeError As Boolean
         Get
-            Return _isShowOutOfRangeErrorError
+            Return _isShowOutOfRangeError
         End Get
         Set(value As Boolean)
-            _isShowOutOfRangeErrorError = value
+            _isShowOutOfRangeError = value
         End Set
     End Property
 
@@ -1067,18 +1067,18 @@ Public Class BtTextBox
                 Return
             End If
 
-            CodeReadDetailSettings.SetFullDetectionSeparator(0)
+            CodeReadDetailSettings.SetFullDetectionSeparator(TerminalSetting.SEPARATOR_FULLDETECTION)
             If (OccuredError(Not SHOW_ERROR)) Then
                 Return
             End If
         End If
 
-        CodeReadDetailSettings.SetGS1128Separator(Asc(" "))
+        CodeReadDetailSettings.SetGS1128Separator(TerminalSetting.SEPARATOR_EAN128)
         If (OccuredError(Not SHOW_ERROR)) Then
             Return
         End If
 
-        CodeReadDetailSettings.SetCompositeSeparator(Asc(" "))
+        CodeReadDetailSettings.SetCompositeSeparator(TerminalSetting.SEPARATOR_COMPOSITE)
         If (OccuredError(Not SHOW_ERROR)) Then
             Return
         End If
@@ -1281,12 +1281,12 @@ Public Class BtTextBox
                 Return False
             End If
 
-            Dim fixedText As Decimal = MathUtility.ParseToDecimal(checkTarget)
+            Dim parsedValue As Decimal = MathUtility.ParseToDecimal(checkTarget)
             If ErrorManager.GetError() <> Nothing Then
                 Return False
             End If
 
-            If (Not CheckRange(fixedText)) Then
+            If (Not CheckRange(parsedValue)) Then
                 Return False
             End If
         Else
@@ -1339,7 +1339,7 @@ Public Class BtTextBox
         ' The warning is shown only when IsShowOutOfRangeError is set; the value is rejected
         ' either way.
         If (Not MathUtility.InRange(checkTarget, _minimum, _maximum)) Then
-            If (_isShowOutOfRangeErrorError) Then
+            If (_isShowOutOfRangeError) Then
                 ShowMessageBox("範囲外の数値です。",
                                "警告",
                                MessageBoxButtons.OK,
@@ -1524,8 +1524,8 @@ Public Class BtTextBox
 
             ' Whenever edit mode is left, the key character mode is set to 6; the call is skipped
             ' when the mode is already 6.
-            If _currentImeSetting <> 6 Then
-                SetKeyCharacter(6)
+            If _currentImeSetting <> NativeConstants.KEY_CHARACTER_ALPHANUMERIC Then
+                SetKeyCharacter(NativeConstants.KEY_CHARACTER_ALPHANUMERIC)
             End If
 
             NativeMethods.HideCaret(Handle)
@@ -1797,7 +1797,7 @@ Public Class BtTextBox
     Private Sub BaseTextBox_GotFocus(sender As Object, e As EventArgs) Handles MyBase.GotFocus
         ' DisableMessage is backed up and restored in Finally, so dialogs stay suppressed only for
         ' the duration of this handler, even if an exception is thrown.
-        Dim xMessageUtilityDisableMessageBackup As Boolean = MessageUtility.DisableMessage
+        Dim savedDisableMessage As Boolean = MessageUtility.DisableMessage
         Try
             MessageUtility.DisableMessage = True
 
@@ -1827,19 +1827,19 @@ Public Class BtTextBox
             ' Every key bit is passed except those collected in flag.
             Device.btSetKeyEnable(UInteger.MaxValue Xor flag)
 
-            SetKeyCharacter(6)
+            SetKeyCharacter(NativeConstants.KEY_CHARACTER_ALPHANUMERIC)
             _warningDisplay = False
             ' The focused colours go through MyBase, so _foreColor and _backColor keep the
             ' unfocused colours that LostFocus restores.
             MyBase.ForeColor = _focusedForeColor
             MyBase.BackColor = _focusedBackColor
         Finally
-            MessageUtility.DisableMessage = xMessageUtilityDisableMessageBackup
+            MessageUtility.DisableMessage = savedDisableMessage
         End Try
     End Sub
 
     Private Sub BaseTextBox_LostFocus(sender As Object, e As EventArgs) Handles MyBase.LostFocus
-        Dim xMessageUtilityDisableMessageBackup As Boolean = MessageUtility.DisableMessage
+        Dim savedDisableMessage As Boolean = MessageUtility.DisableMessage
         Try
             ' This early return still runs the Finally block. The frame is redrawn,
             ' DetachScanEvent is raised and DisableMessage is restored, but validation, scanner
@@ -1880,7 +1880,7 @@ Public Class BtTextBox
         Finally
             DrawFocusFrame()
             RaiseEvent DetachScanEvent(Me, e)
-            MessageUtility.DisableMessage = xMessageUtilityDisableMessageBackup
+            MessageUtility.DisableMessage = savedDisableMessage
         End Try
     End Sub
 
@@ -1891,12 +1891,12 @@ Public Class BtTextBox
         If CInt(e.KeyCode) = CHAR_KEY Then  ' CHAR_KEY = &H97
             If (TerminalSetting.OS_LANGUAGE_NAME.StartsWith("ja", StringComparison.OrdinalIgnoreCase)) Then
                 ' 日本語は2種類♬
-                If (_currentImeSetting = 6) Then
+                If (_currentImeSetting = NativeConstants.KEY_CHARACTER_ALPHANUMERIC) Then
                     ' 6→5へ
                     SetKeyCharacter(5)
                 Else
                     ' 5(名称未定) →6へ
-                    SetKeyCharacter(6)
+                    SetKeyCharacter(NativeConstants.KEY_CHARACTER_ALPHANUMERIC)
                 End If
             Else
                 ' 中国語は5種類
@@ -1906,7 +1906,7 @@ Public Class BtTextBox
     End Sub
 
     Public Sub BaseTextBox_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
-        Dim executed As Action(Of Enums.KeyOperationType, Boolean, Boolean)
+        Dim changeModeAction As Action(Of Enums.KeyOperationType, Boolean, Boolean)
 
         If e.Handled Then
             Return
@@ -1967,8 +1967,8 @@ Public Class BtTextBox
                 ' again.
                 If (_keyOperationType <> Enums.KeyOperationType.EditMode) Then
                     SelectAll()
-                    executed = AddressOf ChangeMode
-                    BeginInvoke(executed, Enums.KeyOperationType.EditMode, True, True)
+                    changeModeAction = AddressOf ChangeMode
+                    BeginInvoke(changeModeAction, Enums.KeyOperationType.EditMode, True, True)
                 End If
         End Select
     End Sub

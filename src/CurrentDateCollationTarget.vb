@@ -71,7 +71,7 @@ Public Class CurrentDateCollationTarget
     ''' <summary>
     ''' Implements the interface event under another name. The shown code never raises it.
     ''' </summary>
-    Private Event CollationCountUpdated As EventHandler Implements ICollationTarget.CollationCountInitialized
+    Private Event CollationCountInitialized As EventHandler Implements ICollationTarget.CollationCountInitialized
 
     ''' <summary>
     ''' No input control backs this target.
