@@ -1207,7 +1207,7 @@ Public Class BtCollationControl
     Private Sub ResetCurrentIteration()
 
         ' Also clears the limit flag, so a new round can collate up to CollationCount times again.
-        Me._currentIteration = 1
+        Me._currentIteration = CURRENT_ITERATION_DEFAULT
 
         Me._isOverCollationCount = False
 
@@ -1235,19 +1235,19 @@ Public Class BtCollationControl
     Private Sub ComparisonDataInputForCollation(ByVal sender As Object, ByVal e As DataInputEventArgs)
 
         ' Failed inputs neither add a value nor update the label.
-        If CBool(e.Result) = False Then
+        If e.Result = False Then
             Return
         End If
 
         If CollationPattern.NToN = Me._collationPattern Then
-            Dim targetain As ICollationTarget = TryCast(sender, ICollationTarget)
-            If IsNothing(targetain) Then
+            Dim target As ICollationTarget = TryCast(sender, ICollationTarget)
+            If IsNothing(target) Then
                 Return
             End If
 
             ' In N:N, each accepted comparison entry is stored as another row of values to collate
             ' against.
-            targetain.AddCollationValue()
+            target.AddCollationValue()
         End If
 
         Me.UpdateCollationCountLabel(Me, EventArgs.Empty)
@@ -1450,15 +1450,15 @@ Public Class BtCollationControl
         Dim result As New SortedList(Of Integer, ICollationTarget)
 
         Dim inputItemList As List(Of ICollationTarget) = Me.GetDistinctInputTargets()
-        For Each comparisonItem As ICollationTarget In inputItemList
-            Dim control As IBtInputControl = TryCast(comparisonItem, IBtInputControl)
+        For Each inputItem As ICollationTarget In inputItemList
+            Dim control As IBtInputControl = TryCast(inputItem, IBtInputControl)
             If IsNothing(control) = False AndAlso control.Visible Then
-                result.Add(control.TabIndex, comparisonItem)
+                result.Add(control.TabIndex, inputItem)
             End If
 
-            Dim component As IBtInputComponent = TryCast(comparisonItem, IBtInputComponent)
+            Dim component As IBtInputComponent = TryCast(inputItem, IBtInputComponent)
             If IsNothing(component) = False AndAlso component.Visible Then
-                result.Add(component.TabIndex, comparisonItem)
+                result.Add(component.TabIndex, inputItem)
             End If
         Next
 

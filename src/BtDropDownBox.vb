@@ -735,8 +735,8 @@ Public Class BtDropDownBox
     Dim _keyOperationType As KeyOperationType = KeyOperationType.TabTransition
 
     ''' <summary>コントロールのフォーカス入力状態を設定します。この変更は内部要素のみで行ってください。</summary>
-    Private Sub ChangeMode(ByVal Me_keyOperationType As KeyOperationType)
-        _keyOperationType = Me_keyOperationType
+    Private Sub ChangeMode(ByVal operationType As KeyOperationType)
+        _keyOperationType = operationType
 
         DrawFocusFrame()
     End Sub

@@ -354,7 +354,7 @@ Partial Class BtEnvironmentSettingsForm
         Me._btTextBoxAutoPowerOffTime.IsShared = False
         Me._btTextBoxAutoPowerOffTime.IsShowOutOfRangeError = True
         Me._btTextBoxAutoPowerOffTime.LightingEnabled = True
-        Me._btTextBoxAutoPowerOffTime.Maximum = New Decimal(New Integer() {CType(SECONDS_PER_MINUTE, Integer), 0, 0, 0})
+        Me._btTextBoxAutoPowerOffTime.Maximum = New Decimal(New Integer() {SECONDS_PER_MINUTE, 0, 0, 0})
         Me._btTextBoxAutoPowerOffTime.Minimum = New Decimal(New Integer() {0, 0, 0, 0})
         Me._btTextBoxAutoPowerOffTime.Name = "_btTextBoxAutoPowerOffTime"
         Me._btTextBoxAutoPowerOffTime.OcrEnableType = App.Enums.OcrEnableType.BothOcrAndCode

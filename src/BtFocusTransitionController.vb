@@ -193,11 +193,11 @@ Public Class BtFocusTransitionController
         ' A source that is neither a Control nor an IBtInputComponent skips the reset but still
         ' moves focus.
         If (TypeOf _transitionSource Is Control) Then
-            Dim sCnt As Control = CType(_transitionSource, Control)
-            FocusTransitionUtility.ResetTargetControls(sCnt, _transitionDestination, _resetControlCollection, _resetComponentCollection)
+            Dim sourceControl As Control = CType(_transitionSource, Control)
+            FocusTransitionUtility.ResetTargetControls(sourceControl, _transitionDestination, _resetControlCollection, _resetComponentCollection)
         ElseIf (TypeOf _transitionSource Is IBtInputComponent) Then
-            Dim sCnt As IBtInputComponent = CType(_transitionSource, IBtInputComponent)
-            FocusTransitionUtility.ResetTargetControls(sCnt, _transitionDestination, _resetControlCollection, _resetComponentCollection)
+            Dim sourceComponent As IBtInputComponent = CType(_transitionSource, IBtInputComponent)
+            FocusTransitionUtility.ResetTargetControls(sourceComponent, _transitionDestination, _resetControlCollection, _resetComponentCollection)
         End If
 
         'テキストボックスの場合、ControlledFocus=falseにする処理を追加

@@ -567,12 +567,12 @@ Partial Public Class BtHistoryDataView
         ' It is not what gets written.
         Dim currentRowData As New List(Of FieldValuePair)
         For i As Integer = 0 To _btDataFormatControl.Count - 1
-            Dim field2 As String = _currentRecordField(i + 1)
-            Dim value2 As String = _currentRecordValue(i + 1)
+            Dim rowField As String = _currentRecordField(i + 1)
+            Dim rowValue As String = _currentRecordValue(i + 1)
             If field = _currentRecordField(i + 1) Then
-                value2 = value
+                rowValue = value
             End If
-            currentRowData.Add(New FieldValuePair(field2, value2))
+            currentRowData.Add(New FieldValuePair(rowField, rowValue))
         Next
 
         '更新予定データがバッファサイズを超えていないか確認

@@ -647,7 +647,7 @@ Public Class BtInputItemCountControl
     End Function
 
     Private Sub NumberInputOnTabTranslation_GotFocus(sender As Object, e As EventArgs)
-        Dim tmp = MessageUtility.DisableMessage
+        Dim savedDisableMessage = MessageUtility.DisableMessage
         Try
             MessageUtility.DisableMessage = True
             _focusedInput = CType(sender, BtTextBox)
@@ -664,12 +664,12 @@ Public Class BtInputItemCountControl
             _scannedEventAttatched = True
         Finally
             ' The previous message setting is restored even when attaching throws.
-            MessageUtility.DisableMessage = tmp
+            MessageUtility.DisableMessage = savedDisableMessage
         End Try
     End Sub
 
     Private Sub NumberInput_LostFocus(sender As Object, e As EventArgs)
-        Dim tmp = MessageUtility.DisableMessage
+        Dim savedDisableMessage = MessageUtility.DisableMessage
         Try
             MessageUtility.DisableMessage = True
         Finally
@@ -677,7 +677,7 @@ Public Class BtInputItemCountControl
             ' effect.
             RemoveHandler Dispatcher.MESSAGE_LOOP_INSTANCE.ScannedEvent, AddressOf OnScannedInInputQuantity
             _scannedEventAttatched = False
-            MessageUtility.DisableMessage = tmp
+            MessageUtility.DisableMessage = savedDisableMessage
         End Try
     End Sub
 

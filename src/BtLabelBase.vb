@@ -481,14 +481,14 @@ Public Class BtLabelBase
             targetRectangle.Inflate(-2, -2)
         End If
 
-        Dim originalLineLength As String
-        Dim borderedLineCount As Single = 0
+        Dim normalizedText As String
+        Dim totalTextHeight As Single = 0
         Dim piledTexts As New List(Of String)
 
         ' CRLF is first reduced to CR so one split yields one entry per line; a lone CR also ends
         ' a line.
-        originalLineLength = Text.Replace(Environment.NewLine, vbCr)
-        Dim originalLines As String() = originalLineLength.Split(vbCr.ToCharArray)
+        normalizedText = Text.Replace(Environment.NewLine, vbCr)
+        Dim originalLines As String() = normalizedText.Split(vbCr.ToCharArray)
 
         For Each originalLine As String In originalLines
             ' A blank line is measured as a space so it still takes up one line height.
@@ -502,7 +502,7 @@ Public Class BtLabelBase
             If placeForCharctorMeasureString.Width <= targetRectangle.Width Then
                 piledTexts.Add(originalLine)
                 ' This sum is a height in pixels, used below to centre the block vertically.
-                borderedLineCount += placeForCharctorMeasureString.Height
+                totalTextHeight += placeForCharctorMeasureString.Height
             Else
                 Dim lineParts As String = String.Empty
                 Dim adjecentCharctor As String
@@ -511,11 +511,11 @@ Public Class BtLabelBase
                 ' and the part is closed when that would overflow. With room for three characters,
                 ' "ABCDE" gives "ABC" and "DE". A single character wider than the area still gets
                 ' its own line.
-                For parentIndex As Integer = 0 To originalLine.Length - 1
-                    lineParts = lineParts & originalLine(parentIndex)
+                For charIndex As Integer = 0 To originalLine.Length - 1
+                    lineParts = lineParts & originalLine(charIndex)
 
-                    If parentIndex + 1 <= originalLine.Length - 1 Then
-                        adjecentCharctor = originalLine(parentIndex + 1)
+                    If charIndex + 1 <= originalLine.Length - 1 Then
+                        adjecentCharctor = originalLine(charIndex + 1)
                     Else
                         adjecentCharctor = String.Empty
                     End If
@@ -523,19 +523,19 @@ Public Class BtLabelBase
                     placeForCharctorMeasureString = e.Graphics.MeasureString(lineParts & adjecentCharctor, Font)
 
                     If targetRectangle.Width < placeForCharctorMeasureString.Width Then
-                        borderedLineCount += placeForCharctorMeasureString.Height
+                        totalTextHeight += placeForCharctorMeasureString.Height
                         piledTexts.Add(lineParts)
                         lineParts = String.Empty
 
-                        If parentIndex = originalLine.Length - 1 Then
+                        If charIndex = originalLine.Length - 1 Then
                             If Not String.IsNullOrEmpty(adjecentCharctor) Then
-                                borderedLineCount += placeForCharctorMeasureString.Height
+                                totalTextHeight += placeForCharctorMeasureString.Height
                                 piledTexts.Add(adjecentCharctor)
                             End If
                         End If
-                    ElseIf parentIndex = originalLine.Length - 1 Then
+                    ElseIf charIndex = originalLine.Length - 1 Then
                         ' The last part is kept even when it fits, so no character is lost.
-                        borderedLineCount += placeForCharctorMeasureString.Height
+                        totalTextHeight += placeForCharctorMeasureString.Height
                         piledTexts.Add(lineParts)
                     End If
                 Next
@@ -550,8 +550,8 @@ Public Class BtLabelBase
                 ' The block is centred only when it fits; a taller block starts at the top and
                 ' rows past the bottom fall outside the control. An area 26 high at Y 2 holding 16
                 ' of text starts at Y 7.
-                If borderedLineCount <= targetRectangle.Height Then
-                    drawStartY += (targetRectangle.Height - borderedLineCount) / 2
+                If totalTextHeight <= targetRectangle.Height Then
+                    drawStartY += (targetRectangle.Height - totalTextHeight) / 2
                 End If
 
                 For Each lineText As String In piledTexts

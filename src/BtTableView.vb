@@ -895,7 +895,7 @@ Public Class BtTableView
         RaiseEvent ComparisonValueCountUpdated(Me, System.EventArgs.Empty)
 
         'エラーをクリア
-        Dim temp As String = ErrorManager.GetError()
+        ErrorManager.GetError()
     End Sub
 
     ''' <summary>
@@ -1066,8 +1066,8 @@ Public Class BtTableView
         TableStyles.Clear()
 
         '列幅プロパティデータ
-        Dim dataGridTableStylex1 As DataGridTableStyle = New DataGridTableStyle
-        dataGridTableStylex1.MappingName = displayData.TableName
+        Dim tableStyle As DataGridTableStyle = New DataGridTableStyle
+        tableStyle.MappingName = displayData.TableName
 
         Dim columnStyleWidth As Integer
         Dim columnStyleText As String
@@ -1108,10 +1108,10 @@ Public Class BtTableView
             '表示ヘッダー
             textBoxColumnStyle.HeaderText = columnStyleText
 
-            dataGridTableStylex1.GridColumnStyles.Add(textBoxColumnStyle)
+            tableStyle.GridColumnStyles.Add(textBoxColumnStyle)
         Next
 
-        Me.TableStyles.Add(dataGridTableStylex1)
+        Me.TableStyles.Add(tableStyle)
 
     End Sub
 
@@ -1501,10 +1501,10 @@ Public Class BtTableView
         If Not firstScrollBar.Visible Then : Exit Sub : End If
 
         ' Moves one SmallChange left or right from the current value.
-        Dim amount As Integer = firstScrollBar.Value + _
+        Dim position As Integer = firstScrollBar.Value + _
                    firstScrollBar.SmallChange * If(direction, 1, -1)
 
-        firstScrollBar.Value = amount
+        firstScrollBar.Value = position
     End Sub
 
 #End Region

@@ -34,16 +34,16 @@ Partial Public Class DateAndTimeSettingDialog
 
     Private Sub EditDateAndTimeDialog_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ' 現在のシステム日付を取得・初期表示
-        Dim today As DateTime = Now
+        Dim currentDateTime As DateTime = Now
 
         ' 日付を設定
-        Me._inputDateBox.Text = DateUtility.FormatDate(today, Me._inputDateBox.OutputPattern, Me._inputDateBox.OutputSeparator)
+        Me._inputDateBox.Text = DateUtility.FormatDate(currentDateTime, Me._inputDateBox.OutputPattern, Me._inputDateBox.OutputSeparator)
         ErrorManager.GetError()
 
         ' 時刻を設定
-        Me._hourTextBox.InitialText = today.Hour.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        Me._hourTextBox.InitialText = currentDateTime.Hour.ToString(System.Globalization.CultureInfo.InvariantCulture)
         ' Invariant formatting without padding, so 9:05 shows as "9" and "5".
-        Me._minuteTextBox.InitialText = today.Minute.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        Me._minuteTextBox.InitialText = currentDateTime.Minute.ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Sub
 
     ''' <summary>
@@ -62,19 +62,19 @@ Partial Public Class DateAndTimeSettingDialog
         ' dialog closes even after a failure.
         Try
             ' 日付を取得する
-            Dim date1 As DateTime = Me._inputDateBox.DisplayDate
+            Dim selectedDate As DateTime = Me._inputDateBox.DisplayDate
 
             ' Only the year, month and day of this value are kept. The time comes from the hour
             ' and minute boxes, with seconds set to 0.
-            date1 = DateUtility.RoundDate(date1, MIN_SYSTEM_DATE_TIME, MAX_SYSTEM_DATE_TIME)
+            selectedDate = DateUtility.RoundDate(selectedDate, MIN_SYSTEM_DATE_TIME, MAX_SYSTEM_DATE_TIME)
 
             ' 時刻を取得する
-            Dim date2 As New DateTime(date1.Year, date1.Month, date1.Day, Integer.Parse(Me._hourTextBox.Text, System.Globalization.CultureInfo.InvariantCulture), Integer.Parse(Me._minuteTextBox.Text, System.Globalization.CultureInfo.InvariantCulture), 0)
+            Dim selectedDateTime As New DateTime(selectedDate.Year, selectedDate.Month, selectedDate.Day, Integer.Parse(Me._hourTextBox.Text, System.Globalization.CultureInfo.InvariantCulture), Integer.Parse(Me._minuteTextBox.Text, System.Globalization.CultureInfo.InvariantCulture), 0)
 
             ' 日付・時刻をシステムに設定する
-            Today = date1
+            Today = selectedDate
             ' The date is set first, then the time of day.
-            TimeOfDay = date2
+            TimeOfDay = selectedDateTime
         Catch ex As Exception
             MessageUtility.ShowMessage("日付・時刻の設定に失敗しました。")
         End Try
