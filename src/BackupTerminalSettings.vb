@@ -53,8 +53,8 @@ Public Class BackupTerminalSettings
     Private Shared _lowAngleLightingTargetValue As Short = DEFAULT_LOW_ANGLE_LIGHTING_TARGET_VALUE
     Private Shared _threeDLightingEnabled As Boolean = False
     Private Shared _threeDLightingTargetValue As Short = DEFAULT_THREE_D_LIGHTING_TARGET_VALUE
-    Private Shared _targetArea As App.Enums.TargetArea = App.Enums.TargetArea.Middle
-    Private Shared _scan3D As App.Enums.Scan3D = App.Enums.Scan3D.ConcaveAndConvex
+    Private Shared _targetArea As App.Enums.TargetArea = DEFAULT_TARGET_AREA
+    Private Shared _scan3D As App.Enums.Scan3D = DEFAULT_SCAN_3D
     Private Shared _liveViewEnabled As Boolean = True
     Private Shared _distanceLedEnabled As Boolean = True
 
@@ -249,16 +249,16 @@ Public Class BackupTerminalSettings
         If ErrorManager.GetError() = Nothing Then
             If scanRangeType = App.Enums.ScanRangeType.Full Then
                 ' Any length other than four skips the full-detection restore completely.
-                If _fullDetectionSettings.Length = 4 Then
-                    Dim fullDetectionSetting As Integer = 0
+                If _fullDetectionSettings.Length = MAX_COUNT_FULL_DETECTION_SETTING Then
+                    Dim validSettingCount As Integer = 0
                     ' Counts the leading usable entries and stops at the first one with code type
                     ' 0 or zero steps. For example, QR, QR, then an empty slot gives 2. Entries
                     ' after a gap are never counted.
                     For i As Integer = 0 To _fullDetectionSettings.Length - 1
                         If _fullDetectionSettings(i).CodeType = CType(0, App.Enums.FullDetectionCodeType) OrElse _fullDetectionSettings(i).StepCount = 0 Then Exit For
-                        fullDetectionSetting += 1
+                        validSettingCount += 1
                     Next i
-                    CodeReadDetailSettings.SetFullDetectionSetting(fullDetectionSetting, _fullDetectionSettings)
+                    CodeReadDetailSettings.SetFullDetectionSetting(validSettingCount, _fullDetectionSettings)
                 End If
             End If
         End If

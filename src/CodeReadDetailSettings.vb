@@ -473,7 +473,7 @@ Public Class CodeReadDetailSettings
     Public Shared Sub SetScan3D(
         ByVal scan3D As App.Enums.Scan3D
     )
-        Dim option_data = Convert.ToInt32(CInt(scan3D))
+        Dim option_data = CInt(scan3D)
 
         Dim ptr_setting = IntPtr.Zero
 
@@ -657,7 +657,7 @@ Public Class CodeReadDetailSettings
         ' At least four entries are required. Only indices 0 to 3 are sent, and any further
         ' entries are ignored. Each entry must provide step settings 0 to 3. A Nothing entry
         ' raises an exception, which the Catch reports as a failed setting.
-        If fullDetectionSettings Is Nothing OrElse fullDetectionSettings.Length < 4 Then
+        If fullDetectionSettings Is Nothing OrElse fullDetectionSettings.Length < BackupTerminalSettings.MAX_COUNT_FULL_DETECTION_SETTING Then
             ErrorManager.SetError("多段読みの設定に失敗しました。")
             Return
         End If

@@ -135,13 +135,13 @@ Public Class DbAccess
 
 
             ' : 指定されたデータベースを既に開けていたら、データベースのインデックスを返す
-            Dim oDbC As DbConnectionItem
+            Dim cachedConnection As DbConnectionItem
             ' Runs after CloseCollisionDatabase, so an entry whose files clash with the request is
             ' already gone. Reuse matches on the main name only. When subDbName is empty, a cached
             ' entry that has a sub database attached is returned as it is.
-            oDbC = FindDatabaseConnection(dbName)
-            If Not IsNothing(oDbC) Then
-                Return oDbC.DbIndex
+            cachedConnection = FindDatabaseConnection(dbName)
+            If Not IsNothing(cachedConnection) Then
+                Return cachedConnection.DbIndex
             End If
 
             ' : 開いているデータベースの数をカウント
@@ -163,7 +163,7 @@ Public Class DbAccess
             Dim CloseNum As Integer
             ' Keeps at most 7 database files open at once. Example: with 6 open and a request that
             ' attaches a sub database, 6 + 2 - 7 = 1, so one entry is closed first.
-            CloseNum = dbCount + openNumNew - 7
+            CloseNum = dbCount + openNumNew - TerminalSetting.MAX_CACHED_CONNECTION
 
             ' : 初期化処理
             If 0 < CloseNum Then
@@ -231,15 +231,15 @@ Public Class DbAccess
     ''' </summary>
     Public Shared Sub Close(ByVal dbName As String)
 
-        Dim dbC As DbConnectionItem
-        dbC = FindDatabaseConnectionWithSubDb(dbName)
+        Dim connection As DbConnectionItem
+        connection = FindDatabaseConnectionWithSubDb(dbName)
 
-        If IsNothing(dbC) Then
+        If IsNothing(connection) Then
             Return
         End If
 
         Try
-            ExecuteSql(dbC.DbIndex, "commit;")
+            ExecuteSql(connection.DbIndex, "commit;")
         Catch dbEx As DbAccessException
             ' : データベース操作中にエラーが発生している可能性があるため
             '   無視する
@@ -249,10 +249,10 @@ Public Class DbAccess
         End Try
 
         ' : クローズ
-        Bt.FileLib.SQLite.btSQLiteClose(dbC.DbIndex)
+        Bt.FileLib.SQLite.btSQLiteClose(connection.DbIndex)
 
         ' : 管理リストから削除
-        RemoveDatabaseConnection(dbC.DatabaseName)
+        RemoveDatabaseConnection(connection.DatabaseName)
 
         ' 解放
         GC.Collect()
@@ -345,15 +345,15 @@ Public Class DbAccess
     ''' same main name.
     ''' </summary>
     Private Shared Sub RemoveDatabaseConnection(ByVal dbName As String)
-        Dim dbIndex As Integer = -1
+        Dim listIndex As Integer = -1
         For i As Integer = 0 To CachedConnections.Count - 1
             If CachedConnections(i).DatabaseName = dbName Then
-                dbIndex = i
+                listIndex = i
                 Exit For
             End If
         Next
-        If dbIndex <> -1 Then
-            CachedConnections.RemoveAt(dbIndex)
+        If listIndex <> -1 Then
+            CachedConnections.RemoveAt(listIndex)
         End If
     End Sub
 
@@ -1613,15 +1613,15 @@ Public Class DbAccess
     ''' </summary>
     Private Shared Function CmdCreate(ByVal dbIndex As Integer) As Integer
 
-        Dim tmp As Integer
+        Dim cmdIndex As Integer
 
-        tmp = Bt.FileLib.SQLite.btSQLiteCmdCreate(dbIndex)
+        cmdIndex = Bt.FileLib.SQLite.btSQLiteCmdCreate(dbIndex)
 
-        If tmp < 0 Then
-            Throw New DbAccessException(tmp)
+        If cmdIndex < 0 Then
+            Throw New DbAccessException(cmdIndex)
         End If
 
-        Return tmp
+        Return cmdIndex
 
     End Function
 
@@ -1631,21 +1631,19 @@ Public Class DbAccess
     ''' </summary>
     Private Shared Function CmdSetCommandText(ByVal dbIndex As Integer, ByVal stateIndex As Integer, ByVal commandText As String) As Integer
 
-        Dim tmp As Integer
+        Dim ret As Integer
 
-        tmp = Bt.FileLib.SQLite.btSQLiteCmdSetCommandText(stateIndex, New StringBuilder(commandText))
+        ret = Bt.FileLib.SQLite.btSQLiteCmdSetCommandText(stateIndex, New StringBuilder(commandText))
 
-        If tmp < 0 Then
-            If tmp = -432 Then
-                Dim sqliteError As Integer = Bt.FileLib.SQLite.btSQLiteGetErrorCode(dbIndex)
-
-                Return sqliteError
+        If ret < 0 Then
+            If ret = -432 Then
+                Return Bt.FileLib.SQLite.btSQLiteGetErrorCode(dbIndex)
             End If
 
-            Return tmp
+            Return ret
         End If
 
-        Return tmp
+        Return ret
 
     End Function
 

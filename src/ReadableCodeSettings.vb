@@ -162,7 +162,6 @@ Public Class ReadableCodeSettings
         Dim stringSize As Integer
         Dim addScanData As String
         Dim resultCode As Integer
-        Dim rowsize As Integer
         Dim scanCodeType As System.UInt16 = 0
 
         Try
@@ -176,9 +175,8 @@ Public Class ReadableCodeSettings
             End If
 
             '文字列のバイト数で、dataを作成する
-            rowsize = stringSize
             ' The buffer is sized exactly to the byte count reported above.
-            ReDim data(rowsize - 1)
+            ReDim data(stringSize - 1)
 
             'データの取得
             resultCode = btScanGetString(data, scanCodeType)

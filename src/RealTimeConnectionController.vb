@@ -149,7 +149,7 @@ Public Class RealTimeConnectionController
     End Sub
 
     Private Function SendJobDataCore(tableName As String, tableFieldValuePairs As List(Of FieldValuePair)) As Boolean
-        If CommLib.RQMgr.btRQSetTimeout(7) <> 0 Then
+        If CommLib.RQMgr.btRQSetTimeout(TerminalSetting.REALTIME_TIMEOUT) <> 0 Then
             ErrorManager.SetCommunicationError()
             Return False
         End If
@@ -675,7 +675,7 @@ Public Class RealTimeConnectionController
             conditions As List(Of ConditionCollection)
         ) As Boolean
 
-        If CommLib.RQMgr.btRQSetTimeout(7) <> 0 Then
+        If CommLib.RQMgr.btRQSetTimeout(TerminalSetting.REALTIME_TIMEOUT) <> 0 Then
             ErrorManager.SetCommunicationError()
             Return False
         End If

@@ -316,7 +316,7 @@ Public Class StringUtility
         ElseIf outputRangeType = App.Enums.OutputRangeType.Ai Then
             ' 範囲名称が 2：文字型範囲指定 の場合
             ' アルファベット後の数字値の型の数値に応じて、アルファベット後の数字を取り出す
-            retVal = AiUtility.GetAi(retVal, outputAiType, CByte(&H20), CByte(&H0), CByte(&H20))
+            retVal = AiUtility.GetAi(retVal, outputAiType, TerminalSetting.SEPARATOR_EAN128, TerminalSetting.SEPARATOR_FULLDETECTION, TerminalSetting.SEPARATOR_COMPOSITE)
             ' 指定範囲外の文字列を消去
             retVal = DeleteCharacters(retVal, exclusionCaracters)
         End If

@@ -149,17 +149,17 @@ Public Class SystemParameterUtility
     Public Shared Function IsTerminalBtw370() As Boolean
         Dim ptr As IntPtr
         Dim errorCode As Integer
-        Dim tmp As String
+        Dim terminalType As String
 
         ' Room for 17 UTF-16 characters (34 bytes), including the terminating null. A match is a
         ' substring test, so any model string that contains BT_W370_TYPE returns True.
         ptr = Runtime.InteropServices.Marshal.AllocCoTaskMem(17 * System.Text.UnicodeEncoding.CharSize)
         errorCode = Bt.SysLib.Terminal.btGetHandyParameter(1, ptr)
-        tmp = Runtime.InteropServices.Marshal.PtrToStringUni(ptr)
+        terminalType = Runtime.InteropServices.Marshal.PtrToStringUni(ptr)
         System.Runtime.InteropServices.Marshal.FreeCoTaskMem(ptr)
 
         If errorCode = 0 Then
-            Return tmp.Contains(BT_W370_TYPE)
+            Return terminalType.Contains(BT_W370_TYPE)
         End If
 
         ErrorManager.SetError("システム設定の取得に失敗しました。")
