@@ -68,8 +68,8 @@ Public Class AiUtility
                     ' For example, "10AB12" followed by the separator yields "AB12" for AI 10. The
                     ' skip below removes 6 characters and leaves the separator to be trimmed on
                     ' the next pass.
-                    Dim aiData_ As String = ExtractData(sepr, data, aiInfo)
-                    If aiData_ = String.Empty Then
+                    Dim extractedValue As String = ExtractData(sepr, data, aiInfo)
+                    If extractedValue = String.Empty Then
                         ' データが読み取れなかったら終了
                         Continue For
                     End If
@@ -77,10 +77,10 @@ Public Class AiUtility
                     If aiInfo.Number = extractionAiNumber Then
                         ' The first match in reading order is returned, and later occurrences of
                         ' the same AI are ignored.
-                        Return aiData_
+                        Return extractedValue
                     Else
                         ' 読み取ったデータを無視
-                        data = data.Substring(aiData_.Length + aiInfo.Number.Length)
+                        data = data.Substring(extractedValue.Length + aiInfo.Number.Length)
                     End If
                 Loop
             Catch

@@ -229,16 +229,16 @@ Public Class BtDataFormatControl
 
     Private Function GetJobDataTableItemTypes(isSavedTable As Boolean) As List(Of FieldTypePair)
 
-        Dim isSavedTableType As String
+        Dim idFieldType As String
 
         Dim types As New List(Of FieldTypePair)
 
         If isSavedTable = True Then
-            isSavedTableType = TYPE_SAVED_ID_FIELD
+            idFieldType = TYPE_SAVED_ID_FIELD
         Else
-            isSavedTableType = TYPE_ID_FIELD
+            idFieldType = TYPE_ID_FIELD
         End If
-        types.Add(New FieldTypePair(NAME_ID_FIELD, isSavedTableType))
+        types.Add(New FieldTypePair(NAME_ID_FIELD, idFieldType))
 
         ' Column order is id first, then items in list order, then date last. The saved table's id
         ' has no autoincrement.
@@ -473,17 +473,17 @@ Public Class BtDataFormatControl
 
     Private Function DeleteJobDataTable(dbName As String) As Boolean
 
-        Return DeleteSavedJobDataTableCore(dbName, False)
+        Return DeleteJobDataTableCore(dbName, False)
 
     End Function
 
     Private Function DeleteSavedJobDataTable(dbName As String) As Boolean
 
-        Return DeleteSavedJobDataTableCore(dbName, True)
+        Return DeleteJobDataTableCore(dbName, True)
 
     End Function
 
-    Private Function DeleteSavedJobDataTableCore(dbName As String, isSavedTable As Boolean) As Boolean
+    Private Function DeleteJobDataTableCore(dbName As String, isSavedTable As Boolean) As Boolean
 
         Dim tableName As String
 

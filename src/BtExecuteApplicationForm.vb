@@ -366,11 +366,11 @@ ERROR_HANDLER:
     ''' <remarks></remarks>
     Private Function CreateArguments() As String
         If IsKScript() Then
-            Dim tmpFilePath As String = PathUtility.Combine(PathUtility.StorageTypeToWindowsPath(_applicationStorageDestination), _applicationFileName)
+            Dim scriptFilePath As String = PathUtility.Combine(PathUtility.StorageTypeToWindowsPath(_applicationStorageDestination), _applicationFileName)
             ' Example: "a.sb3" becomes the storage path joined with "a.sb3" in double quotes, so
             ' its backslashes reach the interpreter as they are, then " -r ", then this assembly's
             ' CodeBase. ApplicationArguments are not used.
-            Return String.Format(KSCRIPT_ARGUMENT_FORMAT, tmpFilePath, Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+            Return String.Format(KSCRIPT_ARGUMENT_FORMAT, scriptFilePath, Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
         End If
         Return _applicationArguments
     End Function

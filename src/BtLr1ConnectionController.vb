@@ -432,10 +432,10 @@ Public Class BtLr1ConnectionController
         End Try
     End Sub
 
-    Private Shared Sub SetDataTerminator(header As String)
+    Private Shared Sub SetDataTerminator(terminator As String)
         Dim terminatorPointer As IntPtr
         Try
-            Dim terminatorAsHex As String = DecodeHexString(header)
+            Dim terminatorAsHex As String = DecodeHexString(terminator)
             terminatorPointer = Runtime.InteropServices.Marshal.StringToBSTR(terminatorAsHex)
 
             Dim retVal As Integer = BiCom.btBiComSetProperty(2, terminatorPointer)
@@ -452,16 +452,16 @@ Public Class BtLr1ConnectionController
 
         ' The input is read as pairs of hex digits. For example, "0D0A" gives the two bytes 0x0D
         ' and 0x0A.
-        Dim string16() As String = New [String](hexString.Length \ 2 - 1) {}
+        Dim hexPairs() As String = New [String](hexString.Length \ 2 - 1) {}
 
-        For i As Integer = 0 To string16.Length - 1
-            string16(i) = CStr(hexString.Chars(i * 2)) & hexString.Chars(i * 2 + 1)
+        For i As Integer = 0 To hexPairs.Length - 1
+            hexPairs(i) = CStr(hexString.Chars(i * 2)) & hexString.Chars(i * 2 + 1)
         Next
 
-        Dim valueArray(string16.Length - 1) As Byte
+        Dim valueArray(hexPairs.Length - 1) As Byte
 
-        For index As Integer = 0 To string16.Length - 1
-            valueArray(index) = Convert.ToByte(string16(index), 16)
+        For index As Integer = 0 To hexPairs.Length - 1
+            valueArray(index) = Convert.ToByte(hexPairs(index), 16)
         Next
 
         ' The bytes are turned back into a string so they can be passed as a BSTR.

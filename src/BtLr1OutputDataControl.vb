@@ -99,7 +99,7 @@ Public Class BtLr1OutputDataControl
         Dim result As Boolean = True
         ' Messages are suppressed during validation, and the caller's setting is restored
         ' afterwards.
-        Dim disableMessageTmp1 As Boolean = MessageUtility.DisableMessage
+        Dim savedDisableMessage As Boolean = MessageUtility.DisableMessage
         MessageUtility.DisableMessage = True
         For i As Integer = 0 To _dataItems.Count - 1
             Dim dataItemScreen As Lr1DataItemScreenData = TryCast(_dataItems(i), Lr1DataItemScreenData)
@@ -123,7 +123,7 @@ Public Class BtLr1OutputDataControl
                 Exit For
             End If
         Next
-        MessageUtility.DisableMessage = disableMessageTmp1
+        MessageUtility.DisableMessage = savedDisableMessage
         Return result
     End Function
 
@@ -164,7 +164,7 @@ Public Class BtLr1OutputDataControl
             End If
 
             Dim data As String = _dataItems(i).GetOutputData(_recordType)
-            Dim data2 As String = _dataItems(i).GetFixedFormattedData(_recordType, data)
+            Dim fixedFormattedData As String = _dataItems(i).GetFixedFormattedData(_recordType, data)
             Dim formattedData As String = _dataItems(i).GetFormattedData(_recordType, data)
 
             result.Add(New OutputDataInfo(i, data))
@@ -180,7 +180,7 @@ Public Class BtLr1OutputDataControl
                 sizeTargetData &= formattedData
 
                 '行数取得用
-                limitSizeTargetData &= data2
+                limitSizeTargetData &= fixedFormattedData
             End If
         Next
 

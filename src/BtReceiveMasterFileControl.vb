@@ -112,20 +112,20 @@ Public Class BtReceiveMasterFileControl
         _transmittingForm.Invoke(New Action(Of String)(AddressOf UpdateTransmittingFormLabel), New Object() {"ファイル受信中"})
 
         '受信するファイル名のリスト分処理を繰り返す
-        For Each fileName In receiveFileNamePairs
+        For Each fileNamePair In receiveFileNamePairs
 
             'デフォルトではファイルを開いた状態でのままになっていることが確認されている。
             'ここでは閉じてからでないとファイルを受信できないため、ファイルを閉じる
-            DbAccess.Close(fileName.LocalFileName.ToString)
+            DbAccess.Close(fileNamePair.LocalFileName.ToString)
             ' The loop stops at the first failed file. Files already received stay in the list,
             ' later ones are not attempted, and Disconnect still runs.
-            If _controller.GetFile(fileName, _timeout, _retryCount) = False Then
+            If _controller.GetFile(fileNamePair, _timeout, _retryCount) = False Then
                 ' リトライしてもダメならあきらめる
                 Exit For
             End If
 
             'ファイルが受信できた場合、受信したファイル一覧に追加する
-            receivedFiles.Add(fileName.LocalFileName.ToString)
+            receivedFiles.Add(fileNamePair.LocalFileName.ToString)
         Next
 
         _controller.Disconnect(_timeout, _retryCount)

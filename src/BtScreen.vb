@@ -152,12 +152,12 @@ Partial Public Class BtScreen
     '-------------------------------------------------------------------
     Public Sub UpdateLogData()
         ' ログデータ表示切替
-        Dim loghistoryDataView1 As BtHistoryDataView = TryCast(Me, BtHistoryDataView)
+        Dim historyDataView As BtHistoryDataView = TryCast(Me, BtHistoryDataView)
         ' The screen itself may be a history view; its log is refreshed only while it is visible,
         ' and before the child views.
-        If loghistoryDataView1 IsNot Nothing AndAlso _
-            loghistoryDataView1.Visible = True Then
-            loghistoryDataView1.SetCurrentLogData()
+        If historyDataView IsNot Nothing AndAlso _
+            historyDataView.Visible = True Then
+            historyDataView.SetCurrentLogData()
         End If
 
 
@@ -371,9 +371,9 @@ Partial Public Class BtScreen
     Public Sub CloseDatabase()
         ' The screen's own master check data is closed first, then that of its children and
         ' components.
-        Dim irsThis As IMasterCheckDataOwnerControl = TryCast(Me, IMasterCheckDataOwnerControl)
-        If irsThis IsNot Nothing Then
-            irsThis.CloseMasterCheckData()
+        Dim masterCheckDataOwner As IMasterCheckDataOwnerControl = TryCast(Me, IMasterCheckDataOwnerControl)
+        If masterCheckDataOwner IsNot Nothing Then
+            masterCheckDataOwner.CloseMasterCheckData()
         End If
 
         ' A single control may own both kinds of data, so both casts are tried on each one.

@@ -240,9 +240,9 @@ Public Class BtSearchViewMasterControl
             Next
 
             ' データベース接続用のファイルパス
-            Dim dbFilePath As String = PathUtility.StorageTypeToWindowsPath(_saveDestination)
+            Dim dbFolderPath As String = PathUtility.StorageTypeToWindowsPath(_saveDestination)
             ' 検索値で照会
-            dt = DbAccess.SelectValues(PathUtility.Combine(dbFilePath, _masterDataName),
+            dt = DbAccess.SelectValues(PathUtility.Combine(dbFolderPath, _masterDataName),
                                        "htdat", Nothing, keys, False, FilteringMatchType.ExactMatch, _
                                        False, Nothing, _maxDataCount, 0)
         Else
@@ -465,10 +465,10 @@ Public Class BtSearchViewMasterControl
         End If
 
         ' データベース接続用のファイルパス
-        Dim dbFilePath As String = PathUtility.StorageTypeToWindowsPath(_saveDestination)
+        Dim dbFolderPath As String = PathUtility.StorageTypeToWindowsPath(_saveDestination)
         ' The path is built the same way as in the local search, so it names the database that
         ' search opened.
-        DbAccess.Close(PathUtility.Combine(dbFilePath, _masterDataName))
+        DbAccess.Close(PathUtility.Combine(dbFolderPath, _masterDataName))
     End Sub
 
 #End Region

@@ -25,10 +25,8 @@ Public Class BtTopMenuWindowForm
             dialog.ClearSharedParameterWhenJobClose()
         End Using
 
-        '同日集計対応（20111028） ここから *********************************************************
         'メニュートップでは全てGY（可・不明はGX）
         ReadableCodeSettings.SetServiceEnable(False)
-        '同日集計対応（20111028） ここまで *********************************************************
         Me.AddEvent()
         Me._isInitialized = True
     End Sub
@@ -157,8 +155,7 @@ Public Class BtTopMenuWindowForm
     ''' </summary>
     ''' <returns>ファイル名ペアリスト</returns>
     Public Shared Function GetAllMasterFileNamePairs() As List(Of TransferFileNamePair)
-        Dim pairs = New List(Of TransferFileNamePair)()
-        Return pairs
+        Return New List(Of TransferFileNamePair)()
     End Function
 
 

@@ -352,12 +352,12 @@ Public Class DateUtility
     ''' <returns>計算結果値</returns>
     ''' <remarks></remarks>
     Public Shared Function CalculateDate(targetDate As Date, calculationType As App.Enums.OperationKind, calculationTarget As App.Enums.OperationUnit, value As Integer) As Date
-        Dim content As Integer = value
+        Dim signedValue As Integer = value
 
         If calculationType = App.Enums.OperationKind.Subtraction Then
             ' Subtraction is done by adding the negated value, so the same Add calls serve both
             ' kinds.
-            content = 0 - value
+            signedValue = 0 - value
         End If
 
         Try
@@ -366,17 +366,17 @@ Public Class DateUtility
             If calculationType = App.Enums.OperationKind.Addition OrElse calculationType = App.Enums.OperationKind.Subtraction Then
                 Select Case calculationTarget
                     Case App.Enums.OperationUnit.Year
-                        Return targetDate.AddYears(content)
+                        Return targetDate.AddYears(signedValue)
                     Case App.Enums.OperationUnit.Month
-                        Return targetDate.AddMonths(content)
+                        Return targetDate.AddMonths(signedValue)
                     Case App.Enums.OperationUnit.Day
-                        Return targetDate.AddDays(content)
+                        Return targetDate.AddDays(signedValue)
                 End Select
             End If
         Catch ex As ArgumentOutOfRangeException
             ' A result beyond the range of Date is clamped to the nearest limit instead of
             ' throwing. For example, subtracting 1 day from Date.MinValue gives Date.MinValue.
-            If content < 0 Then
+            If signedValue < 0 Then
                 targetDate = Date.MinValue
             Else
                 targetDate = Date.MaxValue

@@ -78,10 +78,10 @@ Public Class LogFileOutput
 
                 ' ファイル名に日付を付与する場合
                 If (logFormat.AddDateForFileName = True) Then
-                    Dim releaseDate As Date = LogFileOutput.GetFileNameDate(logFormat)
+                    Dim fileNameDate As Date = LogFileOutput.GetFileNameDate(logFormat)
                     ' Invariant culture keeps the prefix as eight Gregorian digits whatever the
                     ' device culture, giving yyyyMMdd, an underscore, then the target name.
-                    outputFileName = releaseDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "_" & outputFileName
+                    outputFileName = fileNameDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "_" & outputFileName
                 End If
 
 

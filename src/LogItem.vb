@@ -422,7 +422,7 @@ Public MustInherit Class LogItem
     ''' change to any one of them makes the row differ from the stored one.
     ''' </summary>
     Private Function GetLogItemInfoTableFieldValuePairs(ByVal index As Integer) As List(Of FieldValuePair)
-        Dim tmpInt As Integer
+        Dim flagValue As Integer
         Dim fieldValuePairs As New List(Of FieldValuePair)
         fieldValuePairs.Add(New FieldValuePair(NAME_LOG_INDEX_FIELD, CStr(index)))
         fieldValuePairs.Add(New FieldValuePair(NAME_FIELD_NAME_FIELD, TableItemName))
@@ -430,26 +430,26 @@ Public MustInherit Class LogItem
         ' Flags are written as "1" or "0" to fit the integer column. The same applies to IsTime
         ' and OutputDoubleQuotation below.
         If (IsDate) Then
-            tmpInt = 1
+            flagValue = 1
         Else
-            tmpInt = 0
+            flagValue = 0
         End If
-        fieldValuePairs.Add(New FieldValuePair(NAME_IS_DATE_FIELD, CStr(tmpInt)))
+        fieldValuePairs.Add(New FieldValuePair(NAME_IS_DATE_FIELD, CStr(flagValue)))
         If (IsTime) Then
-            tmpInt = 1
+            flagValue = 1
         Else
-            tmpInt = 0
+            flagValue = 0
         End If
-        fieldValuePairs.Add(New FieldValuePair(NAME_IS_TIME_FIELD, CStr(tmpInt)))
+        fieldValuePairs.Add(New FieldValuePair(NAME_IS_TIME_FIELD, CStr(flagValue)))
         ' Enums are stored by their integer value. Renumbering an enum member makes rows that are
         ' already stored stop matching.
         fieldValuePairs.Add(New FieldValuePair(NAME_EXCLUSION_CHARACTERS_FIELD, CStr(CInt(_exclusionCharacters))))
         If (_outputDoubleQuotation) Then
-            tmpInt = 1
+            flagValue = 1
         Else
-            tmpInt = 0
+            flagValue = 0
         End If
-        fieldValuePairs.Add(New FieldValuePair(NAME_OUTPUT_DOUBLE_QUOTATION_FIELD, CStr(tmpInt)))
+        fieldValuePairs.Add(New FieldValuePair(NAME_OUTPUT_DOUBLE_QUOTATION_FIELD, CStr(flagValue)))
         fieldValuePairs.Add(New FieldValuePair(NAME_PADDING_TYPE_FIELD, CStr(CInt(_paddingType))))
         fieldValuePairs.Add(New FieldValuePair(NAME_DATA_ALIGN_TYPE_FIELD, CStr(CInt(_dataAlignType))))
         fieldValuePairs.Add(New FieldValuePair(NAME_DATE_FORMAT_TYPE_FIELD, CStr(CInt(_dateFormatType))))

@@ -123,14 +123,14 @@ Public Class TransmissionController
 		Try
 			Dim protocolDevice As UInt32
 			' 通信経路に応じてプロトコルデバイスを選択しUSBポートの再設定を行う
-			Dim transmissionRouteA As Enums.TransmissionRouteType = transmissionRoute
+			Dim effectiveRoute As Enums.TransmissionRouteType = transmissionRoute
 
 			' 電源ボタンオフ復帰時にユーザーカスタムプログラミングによらない遠隔制御を開始する場合のみ発生するケース
 			If transmissionRoute = Enums.TransmissionRouteType.TerminalSetting Then
-				transmissionRouteA = Enums.TransmissionRouteType.UsbCom
+				effectiveRoute = Enums.TransmissionRouteType.UsbCom
 			End If
 
-			Select Case transmissionRouteA
+			Select Case effectiveRoute
 				Case Enums.TransmissionRouteType.UsbCom
 					protocolDevice = 6UI
 				Case Enums.TransmissionRouteType.Lan
@@ -143,20 +143,20 @@ Public Class TransmissionController
 			Dim usbType As Integer
 			' The USB mode is reopened only when the current setting differs, so a port already in
 			' the wanted mode is left as it is.
-			Dim usbType1 As UInteger
+			Dim usbMode As UInteger
 			Dim usbSpeed As UInteger
-			Bt.CommLib.Usb.btUSBGetSetting(usbType, usbType1, usbSpeed)
+			Bt.CommLib.Usb.btUSBGetSetting(usbType, usbMode, usbSpeed)
 
 			' Change the network to the requested one
-			Select Case transmissionRouteA
+			Select Case effectiveRoute
 				Case Enums.TransmissionRouteType.UsbCom
 					' Change the network to the serial, if the network has not been changed
-					If usbType <> 1 OrElse usbType1 <> 3UI Then
+					If usbType <> 1 OrElse usbMode <> 3UI Then
 						Bt.CommLib.Usb.btUSBOpen(3UI, 0UI)
 					End If
 
 				Case Enums.TransmissionRouteType.Lan
-					If usbType <> 1 OrElse usbType1 <> 2UI Then
+					If usbType <> 1 OrElse usbMode <> 2UI Then
 						Bt.CommLib.Usb.btUSBOpen(2UI, 0UI)
 					End If
 			End Select

@@ -14,10 +14,10 @@ Public Class WLanConnectionController
 
 		Dim isSuccess As Boolean
 
-		Dim normalOffWlanStatus As UInt32
-		Bt.CommLib.Wlan.btWLANGetStatus(normalOffWlanStatus)
+		Dim wlanStatus As UInt32
+		Bt.CommLib.Wlan.btWLANGetStatus(wlanStatus)
 		' Any nonzero status returns True at once, without opening the link or showing the form.
-		If normalOffWlanStatus <> 0UI Then
+		If wlanStatus <> 0UI Then
 			Return True
 		End If
 		Dim connectAction As New System.Action(Sub()
