@@ -543,10 +543,8 @@ Public Class BtInputDateBox
     ''' <remarks></remarks>
     Public Function GetLogData(index As Integer) As String Implements ILogItemControl.GetLogData
         ' The log always uses the common date format, whatever the output pattern. Text that does
-        ' not parse logs today.
-        Dim logData As String = DateUtility.FormatCommonDate(StringToDate(Text))
-        ErrorManager.GetError()
-        Return logData
+        ' not parse logs today, and DisplayDate leaves no conversion error behind.
+        Return DateUtility.FormatCommonDate(DisplayDate)
     End Function
     ''' <summary>
     ''' コントロールに設定されている値をチェックし、不正な状態であれば値を矯正する
