@@ -845,12 +845,13 @@ Public Class DbAccess
     End Function
 
     ''' <summary>
-    ''' Builds a WHERE clause joined by AND, with values inlined through FormatSqlValue. Returns
-    ''' Nothing when a field is not a column of the table (ROWID is accepted). Returns an empty
-    ''' string when there are no pairs, and the DELETE or UPDATE built from it then applies to every
-    ''' row. The pairs argument must not be Nothing.
+    ''' Builds a WHERE clause joined by AND. Text values and empty values are inlined through
+    ''' FormatSqlValue; any other value gets a ? placeholder and is added to conditionValues in
+    ''' placeholder order. Returns Nothing when a field is not a column of the table (ROWID is
+    ''' accepted). Returns an empty string when there are no pairs, and the DELETE or UPDATE built
+    ''' from it then applies to every row. The pairs argument must not be Nothing.
     ''' </summary>
-    Private Shared Function GetSqlCondition(ByVal dbName As String, ByVal tableName As String, ByVal conditionFieldValuePairs As IEnumerable(Of FieldValuePair)) As String
+    Private Shared Function GetSqlCondition(ByVal dbName As String, ByVal tableName As String, ByVal conditionFieldValuePairs As IEnumerable(Of FieldValuePair), ByVal conditionValues As List(Of String)) As String
 
         Dim fieldInfoDic As Dictionary(Of String, String)
 
@@ -870,7 +871,12 @@ Public Class DbAccess
 
             If fieldInfoDic.TryGetValue(conditionPair.Field, targetFieldType) Then
                 ' : [DB2]
-                sqlCondition = sqlCondition & EncloseDoubleQuotations(conditionPair.Field) & " = " & FormatSqlValue(targetFieldType, conditionPair.Value)
+                If GetLowerCaseFieldType(targetFieldType) = SQLITE_DATA_TYPE_TEXT OrElse String.IsNullOrEmpty(conditionPair.Value) Then
+                    sqlCondition = sqlCondition & EncloseDoubleQuotations(conditionPair.Field) & " = " & FormatSqlValue(targetFieldType, conditionPair.Value)
+                Else
+                    sqlCondition = sqlCondition & EncloseDoubleQuotations(conditionPair.Field) & " = ?"
+                    conditionValues.Add(conditionPair.Value)
+                End If
             Else
                 ' : 指定したテーブル内にフィールドが存在しない
                 Return Nothing
@@ -900,8 +906,9 @@ Public Class DbAccess
             '#Region "Sql文の作成"
 
             Dim sqlCondition As String
+            Dim conditionValues As New List(Of String)
 
-            sqlCondition = GetSqlCondition(dbName, tableName, conditionFieldValuePairs)
+            sqlCondition = GetSqlCondition(dbName, tableName, conditionFieldValuePairs, conditionValues)
 
             If sqlCondition Is Nothing Then
                 ' : [DB2]
@@ -916,7 +923,7 @@ Public Class DbAccess
 
             '#End Region
 
-            ExecuteSql(dbIndex, sql, noChache)
+            ExecuteSql(dbIndex, sql, noChache, conditionValues)
 
         Catch dbaEx As DbAccessException
             ' : [DB9]
@@ -1009,7 +1016,8 @@ Public Class DbAccess
             Next
 
             ' : 条件Sql文作成
-            sqlCondition = GetSqlCondition(dbName, tableName, conditionFieldValuePairs)
+            Dim conditionValues As New List(Of String)
+            sqlCondition = GetSqlCondition(dbName, tableName, conditionFieldValuePairs, conditionValues)
 
             If sqlCondition Is Nothing Then
                 ' : [DB2]
@@ -1022,7 +1030,7 @@ Public Class DbAccess
 
             '#End Region
 
-            ExecuteSql(dbIndex, sql, noChache)
+            ExecuteSql(dbIndex, sql, noChache, conditionValues)
 
         Catch dbaEx As DbAccessException
             ' : [DB5]
@@ -1650,14 +1658,15 @@ Public Class DbAccess
 
     ''' <summary>
     ''' Throws DbAccessException on any negative result. For -432 the exception carries the handle's
-    ''' SQLite error code instead of -432.
+    ''' SQLite error code instead of -432. Values for ? placeholders need a command of their own, so
+    ''' they take the no-cache path.
     ''' </summary>
-    Private Shared Sub ExecuteSql(ByVal dbIndex As Integer, ByVal sql As String, Optional ByVal noChache As Boolean = False)
+    Private Shared Sub ExecuteSql(ByVal dbIndex As Integer, ByVal sql As String, Optional ByVal noChache As Boolean = False, Optional ByVal parameterValues As List(Of String) = Nothing)
 
-        If noChache Then
+        If noChache OrElse (parameterValues IsNot Nothing AndAlso 0 < parameterValues.Count) Then
             ' : 更新系のSQLはバインド変数も利用できるため、
             '   キャッシュを行うと、命令セットの組み換えが行われ、元データにより破壊が発生するヒドゥントラブルも発生
-            ExecuteSqlNoCache(dbIndex, sql)
+            ExecuteSqlNoCache(dbIndex, sql, parameterValues)
             Return
         End If
 
@@ -1677,10 +1686,11 @@ Public Class DbAccess
     End Sub
 
     ''' <summary>
-    ''' Prepares a fresh command for this one statement and always deletes it afterwards. Unlike
-    ''' ExecuteSql, any nonzero result from prepare or execute is thrown.
+    ''' Prepares a fresh command for this one statement, binds parameterValues to its ? placeholders
+    ''' in order, and always deletes it afterwards. Unlike ExecuteSql, any nonzero result from
+    ''' prepare or execute is thrown.
     ''' </summary>
-    Private Shared Sub ExecuteSqlNoCache(ByVal dbIndex As Integer, ByVal sql As String)
+    Private Shared Sub ExecuteSqlNoCache(ByVal dbIndex As Integer, ByVal sql As String, ByVal parameterValues As List(Of String))
 
 
         Dim cmdIndex As Integer = CmdCreate(dbIndex)
@@ -1697,6 +1707,12 @@ Public Class DbAccess
                 End If
                 ' : SQLの作成の工程　でエラー
                 Throw New DbAccessException(ret)
+            End If
+
+            If parameterValues IsNot Nothing Then
+                For i As Integer = 0 To parameterValues.Count - 1
+                    Bt.FileLib.SQLite.btSQLiteCmdSetParam(cmdIndex, i, New StringBuilder(parameterValues(i)))
+                Next
             End If
 
             ret = Bt.FileLib.SQLite.btSQLiteCmdExecuteNonQuery(cmdIndex)

@@ -122,6 +122,12 @@ Public Class DbAccessTests
         Assert.Equal("A2,A3", Codes(DbAccess.SelectValues(db, "t", Nothing, Pairs("name=z;qty=9"))))
         DbAccess.UpdateValue(db, "t", Pairs("qty=bad"), Pairs("code=A1"))
         Assert.Equal("出力データに不正なデータが含まれています。", ErrorManager.GetError())
+        ' A number field's condition is a value, so "10-1" is not read as 9.
+        DbAccess.DeleteRecord(db, "t", Pairs("qty=10-1"))
+        Assert.Null(ErrorManager.GetError())
+        Assert.Equal(3, CountRows(db, "t"))
+        DbAccess.UpdateValue(db, "t", Pairs("name=w"), Pairs("qty=1"))
+        Assert.Equal("A1", Codes(DbAccess.SelectValues(db, "t", Nothing, Pairs("name=w"))))
         DbAccess.DeleteRecord(db, "t", Pairs("code=A2"))
         Assert.Equal("A1,A3", Codes(DbAccess.SelectValues(db, "t", Nothing, Nothing)))
         DbAccess.DeleteRecord(db, "t", New List(Of FieldValuePair))
