@@ -678,10 +678,10 @@ Public Class BtLookUpBox
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub InputTextBoxInputted(ByVal sender As Object, ByVal e As DataInputEventArgs)
-        ' The shared parameter is written before DataInput is forwarded, so listeners already see
-        ' the stored values.
-        RegisterSharedParameter()
+        ' DataInput is forwarded first, so the key and result that a listener's lookup sets are
+        ' the ones written to the shared parameter.
         RaiseEvent DataInput(Me, e)
+        RegisterSharedParameter()
     End Sub
 
     ''' <summary>

@@ -252,6 +252,28 @@ Public Class SelectionControlTests
         End Using
     End Sub
 
+    ''' <summary>A shared lookup whose DataInput runs the lookup stores the key just entered and its result.</summary>
+    <Fact>
+    Public Sub SharedLookUpStoresTheKeyAndResultOfThisInput()
+        MakeMaster("LookUpTest.dat", "4901,りんご", "4902,みかん")
+        Using input As New BtTextBox(), replacement As New BtLabel(),
+              lookUp As New BtLookUpBox With {.Name = "Item", .MasterFileName = "LookUpTest.dat", .IsDisplayedSeparatelyInputAndReplacement = True,
+                                              .InputTextBoxToolSettings = input, .ReplacementLabelSettings = replacement,
+                                              .IsShared = True, .SharedParameterKey = "LookUpItem"}
+            AddHandler lookUp.DataInput, Sub(sender, e) lookUp.ReplaceInput(e)
+            Try
+                For Each key In {"4901", "4902"}
+                    input.Text = key
+                    Assert.True(input.EnterData())
+                    Assert.Equal(key, SharedParameterUtility.GetSharedLogParameter("LookUpItem"))
+                Next
+                Assert.Equal("みかん", SharedParameterUtility.GetSharedParameter("LookUpItem"))
+            Finally
+                SharedParameterUtility.ClearSharedParameter("LookUpItem")
+            End Try
+        End Using
+    End Sub
+
     <Theory>
     <InlineData(0, "第1倉庫", "01")>
     <InlineData(2, "店頭", "03")>
