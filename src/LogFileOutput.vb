@@ -125,7 +125,9 @@ Public Class LogFileOutput
                                         ErrorManager.SetError(errorMessage)
                                         writeError = True
                                         ' Drops the text this format has written so far and keeps
-                                        ' the content that existed before the run.
+                                        ' the content that existed before the run. The writer's
+                                        ' buffer goes out first, so disposing it writes nothing more.
+                                        writer.Flush()
                                         fileStream.SetLength(fileOffset)
                                         Exit While
                                     End If
@@ -146,7 +148,8 @@ Public Class LogFileOutput
                     writeError = True
                     Try
                         ' ファイル書き込みエラー発生時に途中までの書き込み内容を破棄するため、FileStream再生成によりファイル位置を先頭に移動する
-                        Using fs As New System.IO.FileStream(outputFilePath, System.IO.FileMode.Append, IO.FileAccess.Write)
+                        ' (Append mode would refuse to cut below the length the file has now)
+                        Using fs As New System.IO.FileStream(outputFilePath, System.IO.FileMode.Open, IO.FileAccess.Write)
                             fs.SetLength(fileOffset)
                         End Using
                     Catch
