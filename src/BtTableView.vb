@@ -1500,9 +1500,15 @@ Public Class BtTableView
 
         If Not firstScrollBar.Visible Then : Exit Sub : End If
 
-        ' Moves one SmallChange left or right from the current value.
+        ' Moves one SmallChange left or right from the current value, held within the bar's
+        ' Minimum and Maximum.
         Dim position As Integer = firstScrollBar.Value + _
                    firstScrollBar.SmallChange * If(direction, 1, -1)
+        If position < firstScrollBar.Minimum Then
+            position = firstScrollBar.Minimum
+        ElseIf firstScrollBar.Maximum < position Then
+            position = firstScrollBar.Maximum
+        End If
 
         firstScrollBar.Value = position
     End Sub

@@ -59,11 +59,33 @@ Public Class JobDataTests
             table.Reset()
             Assert.Equal({"A-001"}, table.GetAllCollationValues(0).Cast(Of String)().ToArray())
 
+            ' Columns wider than the table: in edit mode Left at the leftmost position stays there.
+            Using form As New Form()
+                table.Size = New Size(200, 150)
+                table.DisplayColumnCount = 3
+                table(0) = 150 : table(1) = 150 : table(2) = 150
+                form.Controls.Add(table)
+                form.Show()
+                table.Reset()
+                table.ChangeMode(KeyOperationType.EditMode)
+                table.BaseDataGrid_OnHScroll(New KeyEventArgs(Keys.Left))
+                Assert.Equal(0, table.Controls.OfType(Of HScrollBar)().Single().Value)
+                form.Controls.Remove(table)
+            End Using
+
             Dim target As String = "\SDCard\BT_FILES\drv5\jobdata.csv"
             File.Delete(target)
             Dim written = LogFileOutput.WriteCsv(New List(Of BtDataFormatControl) From {format})
             Assert.Null(ErrorManager.GetError())
             Assert.Equal({target}, written)
+            Assert.Equal({"A-001,5,IN", "A-002,5,IN"}, ReadCsvLines(target))
+
+            ' A later page that cannot be read fails the export and leaves the file as it was.
+            DbAccess.ExecuteUpdateTypeSql(format.PathWindowsLogDataBase, "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 1000) " &
+                                          "INSERT INTO JobData (field1, field2, field3) SELECT 'B-' || i, 1, 'IN' FROM n")
+            DbAccess.ExecuteUpdateTypeSql(format.PathWindowsLogDataBase, "INSERT INTO JobData (field1, field2, field3) VALUES ('C-001', 'x', 'IN')")
+            Assert.Empty(LogFileOutput.WriteCsv(New List(Of BtDataFormatControl) From {format}))
+            Assert.Equal("行の取得に失敗しました。", ErrorManager.GetError())
             Assert.Equal({"A-001,5,IN", "A-002,5,IN"}, ReadCsvLines(target))
         End Using
     End Sub
