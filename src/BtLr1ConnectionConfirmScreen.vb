@@ -291,10 +291,10 @@ Partial Public Class BtLr1ConnectionConfirmScreen
         Handles _searchResultTableView.MouseDown
         Dim hti As DataGrid.HitTestInfo
         hti = _searchResultTableView.HitTest(e.X, e.Y)
-        ' Only a tap on a cell copies its value. Header or empty-area taps leave the text box
-        ' alone, and with a single column the cell is always the address.
+        ' Only a tap on a cell copies its row's address. Header or empty-area taps leave the text
+        ' box alone. The tapped column is not the data column: a row number may be shown first.
         If hti.Type = DataGrid.HitTestType.Cell Then
-            _bdAddressTextBox.Text = CType(_searchResultTableView.GetCellData(hti.Column, hti.Row), String)
+            _bdAddressTextBox.Text = CType(_searchResultTableView.GetCellData(SEARCH_RESULT_COLUMN_ADDRESS_INDEX, hti.Row), String)
         End If
     End Sub
 

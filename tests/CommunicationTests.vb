@@ -262,6 +262,14 @@ Public Class CommunicationTests
             Assert.Equal({"0011AABBCC01", "0011AABBCC02"}, screen.SearchResultTableView.OriginalDataSource.Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToArray())
             Assert.Equal("0011AABBCC01", screen.BdAddressTextBox.Text)
 
+            ' A tap on an address (shown after the row number) puts it in the box, also when tapped again.
+            Dim cell = screen.SearchResultTableView.GetCellBounds(1, 1)
+            For tap = 1 To 2
+                GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(screen.SearchResultTableView, {New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0)})
+                Assert.Equal("0011AABBCC02", screen.BdAddressTextBox.Text)
+            Next
+            screen.BdAddressTextBox.Text = "0011AABBCC01"
+
             ' A changed address asks to save it (the default answer, Yes, saves it).
             screen.ConnectButton.PerformClick()
             Application.DoEvents()
