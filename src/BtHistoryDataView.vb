@@ -854,6 +854,13 @@ Partial Public Class BtHistoryDataView
                     Return
                 End If
 
+                ' The table switches itself to edit mode on Enter before this handler runs, so the
+                ' tab-transition check is not reached: with no records there is no row to edit.
+                If _allRecordCount = 0 Then
+                    _logDisplayTableView.ChangeMode(App.Enums.KeyOperationType.TabTransition)
+                    Return
+                End If
+
                 Dim displayField As String
                 Dim targetField As String
                 Dim value As String

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Text
+Imports JobExample
 
 ''' <summary>
 ''' Job data: records written by BtDataFormatControl, counted, refused, exported as CSV,
@@ -87,6 +88,38 @@ Public Class JobDataTests
             Assert.Empty(LogFileOutput.WriteCsv(New List(Of BtDataFormatControl) From {format}))
             Assert.Equal("行の取得に失敗しました。", ErrorManager.GetError())
             Assert.Equal({"A-001,5,IN", "A-002,5,IN"}, ReadCsvLines(target))
+        End Using
+    End Sub
+
+    ''' <summary>The example job's history screen: F4 deletes all records, after which Enter has no row to edit.</summary>
+    <Fact>
+    Public Sub HistoryDeletesAllRecordsAndThenHasNoRowToEdit()
+        Using form = ShowForm(), catcher As New MessageCatcher(DialogResult.Yes), dialogs As New Timer With {.Interval = 50}
+            Dim format = JobDataScreen.DataFormat
+            DbAccess.DeleteRecord(format.PathWindowsLogDataBase, format.TableName, New List(Of FieldValuePair), False)
+            Dim jobScreen = form.Screens.OfType(Of JobDataScreen)().Single()
+            Find(Of BtTextBox)(jobScreen, "BtTextBox_Code").Text = "A1"
+            Find(Of BtTextBox)(jobScreen, "BtTextBox_Quantity").Text = "3"
+            Assert.True(format.WriteJobData().IsSuccess)
+            Dim history = form.Screens.OfType(Of JobHistoryScreen)().Single()
+            form.ShowJobScreen(form.Screens.IndexOf(history))
+            Assert.Equal("(1/1)", history.RecordNoLabel.Text)
+
+            Dim editDialogs As Integer = 0
+            AddHandler dialogs.Tick, Sub()
+                                         For Each dialog In Application.OpenForms.OfType(Of DeleteConfirmationDialog)().ToList()
+                                             Find(Of BtButton)(dialog, "_deletionAllRecordsButton").PerformClick()
+                                         Next
+                                         For Each dialog In Application.OpenForms.OfType(Of HistoryDataEditDialog)().ToList()
+                                             editDialogs += 1
+                                             dialog.Close()
+                                         Next
+                                     End Sub
+            dialogs.Start()
+            history.DeleteButton.PerformClick()
+            Assert.Equal("(0/0)", history.RecordNoLabel.Text)
+            Press(history.LogDisplayTableView, Keys.Enter)
+            Assert.Equal(0, editDialogs)
         End Using
     End Sub
 
